@@ -7,7 +7,7 @@ Imports System.Xml.XPath
 Partial Public Class frmMainPage
     Inherits System.Windows.Forms.Form
 
-    Private Sub frmMainPage_Load(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub frmMainPage_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         Dim command_arguments(10) As Object
         Dim command_settings(2) As Object
         Dim command_result(2) As String
@@ -112,6 +112,7 @@ Partial Public Class frmMainPage
         web_site_tab = o_tabs.TabPages(2)
         login_tab = o_tabs.TabPages(3)
 
+        o_tabs.SelectedTab = login_tab
         Call o_tabs.TabPages.Remove(process_documents_tab)
         Call o_tabs.TabPages.Remove(setup_tab)
         Call o_tabs.TabPages.Remove(web_site_tab)

@@ -449,7 +449,7 @@ Partial Public Class frmMainPage
                                             ' DataSet.ReadXml can build its tables from it.
                                             myXmlTextReader = New XmlTextReader(list_items.OuterXml, XmlNodeType.Element, Nothing)
                                         Catch ex As Exception
-                                            generic_functions.mdp_log(product_id & ", Process Documents", "Error(4):  " & ex.ToString)
+                                            generic_functions.obreren_log(product_id & ", Process Documents", "Error(4):  " & ex.ToString)
                                         End Try
 
                                         ' Read Xml through a dataset
@@ -491,8 +491,8 @@ Partial Public Class frmMainPage
                                                     item_size = myrow.Item("ows_FileSizeDisplay")
                                                     item_size = item_size.Substring(InStr(item_size, "#"))
                                                 Catch ex As Exception
-                                                    generic_functions.mdp_log(product_id & ", Process Documents", "Error(5):  " & ex.ToString)
-                                                    generic_functions.mdp_log(product_id & ", Process Documents", "File Size:  N/A")
+                                                    generic_functions.obreren_log(product_id & ", Process Documents", "Error(5):  " & ex.ToString)
+                                                    generic_functions.obreren_log(product_id & ", Process Documents", "File Size:  N/A")
                                                     item_size = "N/A"
                                                 End Try
 
@@ -519,8 +519,8 @@ Partial Public Class frmMainPage
                                                         check_size = myrow.Item("ows_FileSizeDisplay")
                                                         check_size = check_size.Substring(InStr(check_size, "#"))
                                                     Catch ex As Exception
-                                                        generic_functions.mdp_log(product_id & ", Process Documents", "Error(6):  " & ex.ToString)
-                                                        generic_functions.mdp_log(product_id & ", Process Documents", "File Size:  N/A")
+                                                        generic_functions.obreren_log(product_id & ", Process Documents", "Error(6):  " & ex.ToString)
+                                                        generic_functions.obreren_log(product_id & ", Process Documents", "File Size:  N/A")
                                                         check_size = "N/A"
                                                     End Try
 
@@ -614,12 +614,12 @@ Partial Public Class frmMainPage
                                                             ' starts. A download that fails afterwards still
                                                             ' leaves this entry in place.
                                                             add_file_history(site_id, profile_folder, file_name, destination_file, category, item_size, item_last_modified, item_source_name)
-                                                            generic_functions.mdp_log("Document Processing", "File Add Request, File:  " & destination_file)
+                                                            generic_functions.obreren_log("Document Processing", "File Add Request, File:  " & destination_file)
                                                         End If
 
                                                         If file_status = "UPDATE" Then
                                                             update_file_history(file_name, destination_file, category, item_size, item_last_modified)
-                                                            generic_functions.mdp_log("Document Processing", "File Update Request, File:  " & destination_file)
+                                                            generic_functions.obreren_log("Document Processing", "File Update Request, File:  " & destination_file)
                                                         End If
 
                                                     End If
@@ -640,7 +640,7 @@ Partial Public Class frmMainPage
                                                         ' the branch without a download.
                                                         pending_document_id = myrow.Item("ows_DocIcon").ToString()
                                                     Catch ex As Exception
-                                                        generic_functions.mdp_log(product_id & ", Process Documents", "Error(7):  " & ex.ToString)
+                                                        generic_functions.obreren_log(product_id & ", Process Documents", "Error(7):  " & ex.ToString)
                                                         pending_document_id = String.Empty
                                                     End Try
                                                     Console.WriteLine(file_name)
@@ -943,7 +943,7 @@ Partial Public Class frmMainPage
                                                             ' A metadata failure is logged as Error(8). The
                                                             ' filter reset below still runs, so the item is not
                                                             ' picked up again.
-                                                            generic_functions.mdp_log(product_id & ", Process Documents", "Error(8):  " & ex.ToString)
+                                                            generic_functions.obreren_log(product_id & ", Process Documents", "Error(8):  " & ex.ToString)
                                                         End Try
 
                                                         'Change the value of the approval field so that the item is no longer processed.
@@ -1054,7 +1054,7 @@ Partial Public Class frmMainPage
                                                             Try
                                                                 myList3.UpdateListItems(my_list_name, myBatch)
                                                             Catch ex As Exception
-                                                                generic_functions.mdp_log(product_id & ", Process Documents", "Error(9):  " & ex.ToString)
+                                                                generic_functions.obreren_log(product_id & ", Process Documents", "Error(9):  " & ex.ToString)
                                                             End Try
                                                         End If
 
@@ -1168,7 +1168,7 @@ Partial Public Class frmMainPage
                                                         Try
                                                             myList2.UpdateListItems(my_list_name, myBatch)
                                                         Catch ex As Exception
-                                                            generic_functions.mdp_log(product_id & ", Process Documents", "Error(9):  " & ex.ToString)
+                                                            generic_functions.obreren_log(product_id & ", Process Documents", "Error(9):  " & ex.ToString)
                                                         End Try
                                                     End If
                                                 End If
@@ -1177,7 +1177,7 @@ Partial Public Class frmMainPage
 
                                         End If
                                     Catch ex As Exception
-                                        generic_functions.mdp_log(product_id & ", Process Documents", "Error(10):  " & ex.ToString)
+                                        generic_functions.obreren_log(product_id & ", Process Documents", "Error(10):  " & ex.ToString)
                                     End Try
 
                                     'Process the document removal flag if it is active.
@@ -1185,7 +1185,7 @@ Partial Public Class frmMainPage
                                         ' Only an exact "Y" turns removal on. The check runs
                                         ' once for each profile node that has the flag,
                                         ' including a flag carried over from a previous node.
-                                        generic_functions.mdp_log("Document Processing", "Document Removal Flag is on for " & category & " category.")
+                                        generic_functions.obreren_log("Document Processing", "Document Removal Flag is on for " & category & " category.")
                                         check_for_deleted_documents()
                                     End If
 
@@ -1197,8 +1197,8 @@ Partial Public Class frmMainPage
                     Catch ex As Exception
                         ' An error here ends the scan of the remaining files in this profile
                         ' folder. Processing continues with the next folder.
-                        generic_functions.mdp_log(product_id & ", Process Documents", "Error(11):  " & ex.ToString)
-                        generic_functions.mdp_log(product_id & ", Process Documents", "Check to make sure the selected view contains the expected column names.")
+                        generic_functions.obreren_log(product_id & ", Process Documents", "Error(11):  " & ex.ToString)
+                        generic_functions.obreren_log(product_id & ", Process Documents", "Check to make sure the selected view contains the expected column names.")
                     End Try
                 End If
 

@@ -87,7 +87,7 @@ Partial Public Class frmMainPage
 				writer.Close()
 			End If
 		Catch ex As Exception
-			mdp_log(product_id + ", Check File History", "Error(12):  " + ex.ToString)
+			obreren_log(product_id + ", Check File History", "Error(12):  " + ex.ToString)
 		End Try
 		Try
 			mfname = ""
@@ -138,7 +138,7 @@ Partial Public Class frmMainPage
 				Next
 			Next
 		Catch ex As Exception
-			mdp_log(product_id + ", Check File History", "Error(13):  " + ex.ToString)
+			obreren_log(product_id + ", Check File History", "Error(13):  " + ex.ToString)
 		End Try
 	End Sub
 	''' <summary>
@@ -199,7 +199,7 @@ Partial Public Class frmMainPage
 			nroot.AppendChild(nchild)
 			myXmlDocument.Save(FSA_history_xml)
 		Catch ex As Exception
-			mdp_log(product_id + ", Add File History", "Error(14):  " + ex.ToString)
+			obreren_log(product_id + ", Add File History", "Error(14):  " + ex.ToString)
 		End Try
 	End Sub
 	Private Sub update_file_history(ByVal ofname, ByVal mfname, ByVal category, ByVal fsize, ByVal fdate)
@@ -288,7 +288,7 @@ Partial Public Class frmMainPage
 				Next
 			Next
 		Catch ex As Exception
-			mdp_log(product_id + ", Update File History", "Error(15):  " + ex.ToString)
+			obreren_log(product_id + ", Update File History", "Error(15):  " + ex.ToString)
 		End Try
 		xmlTextWriter.WriteEndElement()
 		xmlTextWriter.WriteEndDocument()
@@ -371,7 +371,7 @@ Partial Public Class frmMainPage
 				Next
 			Next
 		Catch ex As Exception
-			mdp_log(product_id + ", Delete File History", "Error(16):  " + ex.ToString)
+			obreren_log(product_id + ", Delete File History", "Error(16):  " + ex.ToString)
 			counter = 0
 		End Try
 		xmlTextWriter.WriteEndElement()
@@ -420,7 +420,7 @@ Partial Public Class frmMainPage
 								Try
 									MkDir(target_folder)
 								Catch ex As Exception
-									mdp_log(product_id + ", Read Configuration", "Error(17):  " + ex.ToString)
+									obreren_log(product_id + ", Read Configuration", "Error(17):  " + ex.ToString)
 								End Try
 								o_setup_has_changed.Checked = True
 							End If
@@ -456,7 +456,7 @@ Partial Public Class frmMainPage
 			Next
 			o_setup_has_changed.Checked = False
 		Catch ex As Exception
-			mdp_log(product_id + ", Read Configuration", "Error(18):  " + ex.ToString)
+			obreren_log(product_id + ", Read Configuration", "Error(18):  " + ex.ToString)
 		End Try
 	End Sub
 #End Region

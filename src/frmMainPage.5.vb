@@ -93,7 +93,7 @@ Partial Public Class frmMainPage
 
 
         Catch ex As Exception
-            generic_functions.mdp_log(generic_functions.product_id + ", Update Download List", "Error(19):  " + ex.ToString)
+            generic_functions.obreren_log(generic_functions.product_id + ", Update Download List", "Error(19):  " + ex.ToString)
 
         End Try
 
@@ -226,7 +226,7 @@ Partial Public Class frmMainPage
             Next
 
         Catch ex As Exception
-            generic_functions.mdp_log(generic_functions.product_id + ", File Check", "Error(20):  " + ex.ToString)
+            generic_functions.obreren_log(generic_functions.product_id + ", File Check", "Error(20):  " + ex.ToString)
 
         End Try
 

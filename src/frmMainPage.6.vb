@@ -217,7 +217,7 @@ Partial Public Class frmMainPage
                 Catch ex As Exception
                     ' A load or parse error is logged, and the closing and copying below still
                     ' run.
-                    mdp_log(product_id & ", Save Setup", "Error(25):  " & ex.ToString)
+                    obreren_log(product_id & ", Save Setup", "Error(25):  " & ex.ToString)
                 End Try
 
                 ' Runs after an error too. WriteEndDocument closes any element still open, so the
@@ -252,7 +252,7 @@ Partial Public Class frmMainPage
                                         Kill(o_previous_target_folder.Text & "\" & dra_f.ToString)
 
                                     Catch ex As Exception
-                                        mdp_log(product_id & ", Save Setup", "ERROR(25a):  " & dra_f.ToString & " - " & ex.ToString)
+                                        obreren_log(product_id & ", Save Setup", "ERROR(25a):  " & dra_f.ToString & " - " & ex.ToString)
                                     End Try
 
                                 End If
@@ -260,7 +260,7 @@ Partial Public Class frmMainPage
                         End If
                     End If
                 Catch ex As Exception
-                    mdp_log(product_id & ", Save Setup", "ERROR(25b):  " & ex.ToString)
+                    obreren_log(product_id & ", Save Setup", "ERROR(25b):  " & ex.ToString)
                 End Try
 
                 ' Only webdata_rowcnt is used from this select; it decides between insert and
@@ -569,7 +569,7 @@ Partial Public Class frmMainPage
 
                                         Next
                                     Catch ex As Exception
-                                        mdp_log(product_id & ", Save Setup", "Error(26):  " & ex.ToString)
+                                        obreren_log(product_id & ", Save Setup", "Error(26):  " & ex.ToString)
                                     End Try
 
                                 End If

@@ -14,7 +14,7 @@ Partial Public Class frmMainPage
                 If validate_folder_selection(fb_dialog.SelectedPath) = True Then
                     Me.o_previous_target_folder.Text = Me.i_target_folder.Text
                     Me.i_target_folder.Text = fb_dialog.SelectedPath
-                    mdp_log("Profile Folder", "Selected new profile folder:  " & Me.i_target_folder.Text)
+                    obreren_log("Profile Folder", "Selected new profile folder:  " & Me.i_target_folder.Text)
                 End If
             Else
                 MsgBox("The selected folder is already in use.  Please select another folder as the target folder.", MsgBoxStyle.Question + MsgBoxStyle.SystemModal + MsgBoxStyle.Critical, "Folder Already In Use")
@@ -45,7 +45,7 @@ Partial Public Class frmMainPage
         Me.o_setup_has_changed.Checked = True
     End Sub
 
-    Private Sub i_site_id_LostFocus(sender As Object, e As System.EventArgs) Handles i_site_id.LostFocus
+    Private Sub i_site_id_LostFocus(sender As Object, e As System.EventArgs) Handles i_site_id.LostFocus, i_account_id.LostFocus, i_account_password.LostFocus
         If Me.o_login_credentials_changed.Checked = True Then
             Me.o_tabs.TabPages.Remove(Me.process_documents_tab)
             Me.o_tabs.TabPages.Remove(Me.setup_tab)
@@ -59,6 +59,10 @@ Partial Public Class frmMainPage
         End If
         Me.o_login_credentials_changed.Checked = False
         Application.DoEvents()
+    End Sub
+
+    Private Sub i_site_id_TextChanged(sender As Object, e As System.EventArgs) Handles i_site_id.TextChanged, i_account_id.TextChanged, i_account_password.TextChanged
+        Me.o_login_credentials_changed.Checked = True
     End Sub
 
     Private Sub i_site_id_SelectedIndexChanged(sender As System.Object, e As System.EventArgs) Handles i_site_id.SelectedIndexChanged
@@ -111,7 +115,7 @@ Partial Public Class frmMainPage
         Return process_documents_error
     End Function
 
-    Private Sub b_login_2_Click(sender As System.Object, e As System.EventArgs) Handles b_login_2.Click
+    Private Sub b_login_2_Click(sender As System.Object, e As System.EventArgs) Handles b_login_2.Click, b_login.Click
 
         Me.o_statusbar.Items.Add("Login in progress...")
         Me.o_initial_login.Checked = True
@@ -176,7 +180,7 @@ Partial Public Class frmMainPage
         Next
         If found <> "" Then
             If Command() = "" Then
-                mdp_log(product_id & ",  User Message", log_msg)
+                obreren_log(product_id & ",  User Message", log_msg)
                 MsgBox(found, MsgBoxStyle.Exclamation, "Service Alert")
             End If
             If site_id <> "SYSTEM" Then
@@ -255,7 +259,7 @@ Partial Public Class frmMainPage
                     If user_lockout = "Y" Then
                         system_cancel = -1
                         site_user_message &= "You will not be able to log back in with this application until the new version is upgraded.  This is due to added functionality that requires the new version."
-                        mdp_log(product_id & ",  User Message", "New version required before using this application again.")
+                        obreren_log(product_id & ",  User Message", "New version required before using this application again.")
                     Else
                         system_cancel = 0
                     End If
@@ -504,7 +508,7 @@ Partial Public Class frmMainPage
         Me.b_setup_update_normal.Visible = False
     End Sub
 
-    Private Sub b_setup_update_changed_Click(sender As System.Object, e As System.EventArgs) Handles b_setup_update_changed.Click
+    Private Sub b_setup_update_changed_Click(sender As System.Object, e As System.EventArgs) Handles b_setup_update_changed.Click, b_setup_update_normal.Click
         Me.i_category_approval_list.EndEdit()
         save_setup()
         Me.b_setup_update.BackColor = button_background_normal
@@ -512,7 +516,7 @@ Partial Public Class frmMainPage
         Me.b_setup_update_normal.Visible = True
     End Sub
 
-    Private Sub b_deactivate_2_Click(sender As System.Object, e As System.EventArgs) Handles b_deactivate_2.Click
+    Private Sub b_deactivate_2_Click(sender As System.Object, e As System.EventArgs) Handles b_deactivate_2.Click, b_deactivate.Click
 
         deactivate_license()
 

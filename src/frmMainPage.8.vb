@@ -91,7 +91,7 @@ Partial Public Class frmMainPage
 
     End Sub
 
-    Private Sub b_send_password_2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles b_send_password_2.Click
+    Private Sub b_send_password_2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles b_send_password_2.Click, b_send_password.Click
         If webdata_url = "http://www.PriveLio.example/dbquery/dbquery_mdp.aspx" Then
             If i_account_id.Text <> "" Then
                 If i_site_id.Text = "802682405" Or i_site_id.Text = "741291070" Then
@@ -505,7 +505,7 @@ Partial Public Class frmMainPage
                                                                         delete_file_and_history(d_file_name, i_target_folder.Text, "I", categoryname, d_site)
 
                                                                         ' Write to log file
-                                                                        mdp_log("Document Processing", "Delete Request, SharePoint document is no longer available:  " & d_file_name)
+                                                                        obreren_log("Document Processing", "Delete Request, SharePoint document is no longer available:  " & d_file_name)
 
                                                                         ' Update the history file
                                                                         TargetFileString_ = d_source_folder.Replace("\", "/")
@@ -515,12 +515,12 @@ Partial Public Class frmMainPage
                                                                 End If
 
                                                             Catch ex1 As Exception
-                                                                mdp_log(product_id & ", " & "Check For Deleted Documents", "Error(27):  " & ex1.ToString())
+                                                                obreren_log(product_id & ", " & "Check For Deleted Documents", "Error(27):  " & ex1.ToString())
                                                                 c_site = sitename
                                                             End Try
 
                                                         Catch ex2 As Exception
-                                                            mdp_log(product_id & ", " & "Check For Deleted Documents", "Error(28):  " & ex2.ToString())
+                                                            obreren_log(product_id & ", " & "Check For Deleted Documents", "Error(28):  " & ex2.ToString())
                                                         End Try
 
                                                     End If
@@ -532,7 +532,7 @@ Partial Public Class frmMainPage
                                         Catch ex As Exception
 
                                             ' Write to the log file
-                                            mdp_log(product_id & ", " & "Check For Deleted Documents", "Error(29):  " & ex.ToString())
+                                            obreren_log(product_id & ", " & "Check For Deleted Documents", "Error(29):  " & ex.ToString())
 
                                         End Try
 
@@ -548,7 +548,7 @@ Partial Public Class frmMainPage
                 Next
 
             Catch ex As Exception
-                mdp_log(product_id & ", " & "Check For Deleted Documents", "Error(30):  " & ex.ToString())
+                obreren_log(product_id & ", " & "Check For Deleted Documents", "Error(30):  " & ex.ToString())
             End Try
 
         End If
@@ -586,7 +586,7 @@ Partial Public Class frmMainPage
 
     End Sub
 
-    Private Sub b_web_site_account_status_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles b_web_site_account_status.Click
+    Private Sub b_web_site_account_status_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles b_web_site_account_status.Click, b_web_site_account_status_contributor.Click
 
         ' ####### START PROGRAM #######
 
@@ -618,7 +618,7 @@ Partial Public Class frmMainPage
 
     End Sub
 
-    Private Sub b_web_site_view_list_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles b_web_site_view_list.Click
+    Private Sub b_web_site_view_list_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles b_web_site_view_list.Click, b_web_site_view_list_contributor.Click
 
         ' ####### START PROGRAM #######
 

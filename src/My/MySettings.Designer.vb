@@ -62,5 +62,30 @@ Namespace My
                 Return CType(Me("SPCollector_WSWebs_Webs"),String)
             End Get
         End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("http://www.PriveLio.example/dbquery/dbquery_mdp.aspx")>  _
+        Public ReadOnly Property webdata_url() As String
+            Get
+                Return CType(Me("webdata_url"),String)
+            End Get
+        End Property
     End Class
+End Namespace
+
+Namespace My
+    
+    <Global.Microsoft.VisualBasic.HideModuleNameAttribute(),  _
+     Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+     Global.System.Runtime.CompilerServices.CompilerGeneratedAttribute()>  _
+    Friend Module MySettingsProperty
+        
+        <Global.System.ComponentModel.Design.HelpKeywordAttribute("My.Settings")>  _
+        Friend ReadOnly Property Settings() As Global.SPCollector.My.MySettings
+            Get
+                Return Global.SPCollector.My.MySettings.Default
+            End Get
+        End Property
+    End Module
 End Namespace

@@ -58,6 +58,7 @@ Module webdata_functions
         Dim web_address As String
         Try
             web_address = New Uri(webdata_url).GetLeftPart(UriPartial.Authority) & "/weblink.aspx?link=" & Uri.EscapeDataString(encrypted_string)
+            obreren_log(product_id & ", Launch Web Page", web_address)
             System.Diagnostics.Process.Start(web_address)
         Catch ex As Exception
             obreren_log(product_id & ", Launch Web Page", "Error(1):  " & ex.ToString)

@@ -146,7 +146,8 @@ Partial Public Class frmMainPage
 	''' folder shares one history file.
 	''' </summary>
 	Public Sub get_history_file(ByVal site_id, ByVal profile_folder, ByVal file_name, ByRef src_xml)
-		src_xml = System.IO.Path.GetDirectoryName(file_name)
+		' Mono keeps the address's "/" where Windows gives "\"; both end up as "\".
+		src_xml = Replace(System.IO.Path.GetDirectoryName(file_name), "/", "\")
 		' Both this line and the next lowercase the whole path, so the site id from the combo box
 		' ends up lowercase too. The text comes from i_site_id, not the site_id argument. Example:
 		' site "S1" and folder "https:\host\docs" give "mdpspc_s1_host_docs".

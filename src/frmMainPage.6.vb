@@ -248,8 +248,8 @@ Partial Public Class frmMainPage
                                         ' both folders. Either case is logged as 25a and the loop
                                         ' goes on. If the new folder does not exist, every copy
                                         ' fails this way.
-                                        FileCopy(o_previous_target_folder.Text & "\" & dra_f.ToString, i_target_folder.Text & "\" & Path.GetFileName(dra_f.ToString))
-                                        Kill(o_previous_target_folder.Text & "\" & dra_f.ToString)
+                                        FileCopy(o_previous_target_folder.Text & "\" & dra_f.Name, i_target_folder.Text & "\" & Path.GetFileName(dra_f.ToString))
+                                        Kill(o_previous_target_folder.Text & "\" & dra_f.Name)
 
                                     Catch ex As Exception
                                         obreren_log(product_id & ", Save Setup", "ERROR(25a):  " & dra_f.ToString & " - " & ex.ToString)

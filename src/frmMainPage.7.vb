@@ -480,7 +480,9 @@ Partial Public Class frmMainPage
                     End If
                 Else
                     If license_sw = "NOTLICENSED" Then
-                        MsgBox("You are not licensed to use this product in stand-a-lone mode.  Please check with support@vendor.example if you feel this message is being displayed in error.", MsgBoxStyle.OkOnly, "Not Licensed")
+                        If Command() = "" Then
+                            MsgBox("You are not licensed to use this product in stand-a-lone mode.  Please check with support@vendor.example if you feel this message is being displayed in error.", MsgBoxStyle.OkOnly, "Not Licensed")
+                        End If
                     Else
                         If Command() = "" Then
                             MsgBox("The current license count has been reached.  One license has to be removed before your account can be activated.  Please check with support@vendor.example to resolve this issue or deactivate a license to proceed.", MsgBoxStyle.OkOnly, "Max License Count Reached")

@@ -335,7 +335,8 @@ Public Class generic_functions
             rtn = -1
         End If
 
-        If InStr(LCase(folder), LCase(Environment.GetFolderPath(Environment.SpecialFolder.ProgramFiles))) > 0 Then
+        ' Mono has no Program Files folder: its empty path would match every folder.
+        If Environment.GetFolderPath(Environment.SpecialFolder.ProgramFiles) <> "" AndAlso InStr(LCase(folder), LCase(Environment.GetFolderPath(Environment.SpecialFolder.ProgramFiles))) > 0 Then
             rtn = -1
         End If
 
@@ -381,7 +382,8 @@ Public Class generic_functions
             flag = -1
         End If
 
-        If InStr(LCase(folder), LCase(Environment.GetFolderPath(Environment.SpecialFolder.ProgramFiles))) > 0 Then
+        ' Mono has no Program Files folder: its empty path would match every folder.
+        If Environment.GetFolderPath(Environment.SpecialFolder.ProgramFiles) <> "" AndAlso InStr(LCase(folder), LCase(Environment.GetFolderPath(Environment.SpecialFolder.ProgramFiles))) > 0 Then
             flag = -1
         End If
 

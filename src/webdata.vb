@@ -25,7 +25,14 @@ Public Class webdata
         Me.Text = "Webdata"
     End Sub
 
-    Private Sub webdata_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
+    Private Sub webdata_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.VisibleChanged
+        ' Shown comes only the first time; each ShowDialog runs the statement once it is up.
+        If Me.Visible Then
+            Me.BeginInvoke(New MethodInvoker(AddressOf run_statement))
+        End If
+    End Sub
+
+    Private Sub run_statement()
         Dim post_values As New NameValueCollection
         Dim client As New WebClient
 

@@ -17,16 +17,16 @@ Public Class login_tab_tests
     Public Sub picking_a_saved_site_id_fills_the_decrypted_account()
         on_ui(Sub()
                   Dim form = main_form()
-                  write_config(account_xml("S100", "ann@example.com", "secret1") & account_xml("S200", "bob@example.com", "secret2"))
+                  write_config(account_xml("100100", "ann@example.com", "secret1") & account_xml("200200", "bob@example.com", "secret2"))
                   SPCollector.generic_functions.get_site_id_list(config_file)
-                  Assert.Equal({"S100", "S200"}, form.i_site_id.Items.Cast(Of String).ToArray())
+                  Assert.Equal({"100100", "200200"}, form.i_site_id.Items.Cast(Of String).ToArray())
 
-                  form.i_site_id.SelectedItem = "S200"
+                  form.i_site_id.SelectedItem = "200200"
                   Assert.Equal("bob@example.com", form.i_account_id.Text)
                   Assert.Equal("secret2", form.i_account_password.Text)
-                  Assert.Equal("Site S200", form.l_site_name.Text)
+                  Assert.Equal("Site 200200", form.l_site_name.Text)
 
-                  form.i_site_id.Text = "S999"
+                  form.i_site_id.Text = "999999"
                   call_handler(form, "i_site_id_SelectedIndexChanged")
                   Assert.Equal("bob@example.com", form.i_account_id.Text)
                   Assert.Contains("No account information found", message_texts.Single())

@@ -27,7 +27,7 @@ Module stand_in_support
             Do
                 line = stand_in_process.StandardOutput.ReadLine()
             Loop Until line Is Nothing OrElse line.Contains("listening")
-            stand_in_process.BeginOutputReadLine()
+            Call New Threading.Thread(Sub() stand_in_process.StandardOutput.ReadToEnd()) With {.IsBackground = True}.Start()
             stand_in_url = "http://127.0.0.1:" & port
         End If
         SPCollector.webdata_functions.webdata_url = stand_in_url & "/dbquery/dbquery_mdp.aspx"

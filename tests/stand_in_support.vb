@@ -27,7 +27,8 @@ Module stand_in_support
             Do
                 line = stand_in_process.StandardOutput.ReadLine()
             Loop Until line Is Nothing OrElse line.Contains("listening")
-            stand_in_process.BeginOutputReadLine()
+            ' The rest of its output is drained, so a full pipe never stops it.
+            stand_in_process.StandardOutput.BaseStream.CopyToAsync(Stream.Null)
             stand_in_url = "http://127.0.0.1:" & port
         End If
         SPCollector.webdata_functions.webdata_url = stand_in_url & "/dbquery/dbquery_mdp.aspx"

@@ -38,7 +38,8 @@ Public Class webdata
         Catch ex As Exception
             obreren_log(product_id & ", Webdata", "Error(1):  " & ex.ToString)
         End Try
-        Me.Close()
+        ' Closed once Shown has returned: Mono raises Shown again on the next ShowDialog only then.
+        Me.BeginInvoke(New MethodInvoker(AddressOf Me.Close))
     End Sub
 
 End Class

@@ -240,7 +240,7 @@ Partial Public Class frmMainPage
                     If no_match = 0 Then
                         delete_file_history(site_id, a_payload & "\" & Path.GetFileNameWithoutExtension(f.FullName), profile_folder)
                         Kill(i_target_folder.Text & "\" & Path.GetFileNameWithoutExtension(f.FullName))
-                        Kill(i_target_folder.Text & "\" & f.ToString)
+                        Kill(i_target_folder.Text & "\" & f.Name)
                         o_setup_has_changed.Checked = False
                     End If
                 End If

@@ -399,7 +399,7 @@ Partial Public Class frmMainPage
                             ' Search for match
                             If InStr(LCase(FileInfo_.ToString()), LCase("mdpspc_" & i_site_id.Text & "_" & d_target_folder & "_" & listname)) > 0 Then
                                 If InStr(LCase(FileInfo_.ToString()), "_history.xml") > 0 Then  ' source file found, check for removal
-                                    file_to_process = my_folder & "\" & FileInfo_.ToString()
+                                    file_to_process = my_folder & "\" & FileInfo_.Name
                                     If Dir(file_to_process, FileAttribute.Normal) <> "" Then
 
                                         ' Open the Collector History File

@@ -24,6 +24,8 @@ Module stand_in_support
             Directory.CreateDirectory(stand_in_data)
             stand_in_process = Process.Start(New ProcessStartInfo("mono", """" & Path.GetFullPath(AppDomain.CurrentDomain.BaseDirectory & "/../../../../stubs/bin/Debug/net48/stand_in.exe") & """ " & port & " """ & stand_in_data & """") With {.UseShellExecute = False, .RedirectStandardOutput = True})
             AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() stand_in_process.Kill()
+            ' The tests run in an AppDomain of their own, which is unloaded rather than exited.
+            AddHandler AppDomain.CurrentDomain.DomainUnload, Sub() stand_in_process.Kill()
             Do
                 line = stand_in_process.StandardOutput.ReadLine()
             Loop Until line Is Nothing OrElse line.Contains("listening")

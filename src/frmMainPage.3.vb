@@ -372,7 +372,7 @@ Partial Public Class frmMainPage
                                             End If
 
                                             ' Yes/no values become the numeric text of Int(True)
-                                            ' or Int(False), so "y" or "yes" becomes "-1" and
+                                            ' or Int(False), so "y" or "yes" becomes "1" and
                                             ' "n" or "no" becomes "0". Other values pass through
                                             ' unchanged, and a second pass leaves converted
                                             ' values alone.
@@ -984,7 +984,7 @@ Partial Public Class frmMainPage
                                                             myBatch.SetAttribute("ViewName", my_view_name)
 
                                                             ' Reset values are converted the same way as filter
-                                                            ' values, and in place: "y" becomes "-1" and "n"
+                                                            ' values, and in place: "y" becomes "1" and "n"
                                                             ' becomes "0".
                                                             If filter_type_1 = "Boolean" Then
                                                                 If LCase(filter_reset_1) = "y" Then

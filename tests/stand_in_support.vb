@@ -24,10 +24,13 @@ Module stand_in_support
             Directory.CreateDirectory(stand_in_data)
             stand_in_process = Process.Start(New ProcessStartInfo("mono", """" & Path.GetFullPath(AppDomain.CurrentDomain.BaseDirectory & "/../../../../stubs/bin/Debug/net48/stand_in.exe") & """ " & port & " """ & stand_in_data & """") With {.UseShellExecute = False, .RedirectStandardOutput = True})
             AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() stand_in_process.Kill()
+            ' The tests run in an AppDomain of their own, which is unloaded rather than exited.
+            AddHandler AppDomain.CurrentDomain.DomainUnload, Sub() stand_in_process.Kill()
             Do
                 line = stand_in_process.StandardOutput.ReadLine()
             Loop Until line Is Nothing OrElse line.Contains("listening")
-            Call New Threading.Thread(Sub() stand_in_process.StandardOutput.ReadToEnd()) With {.IsBackground = True}.Start()
+            ' The rest of its output is drained, so a full pipe never stops it.
+            stand_in_process.StandardOutput.BaseStream.CopyToAsync(Stream.Null)
             stand_in_url = "http://127.0.0.1:" & port
         End If
         SPCollector.webdata_functions.webdata_url = stand_in_url & "/dbquery/dbquery_mdp.aspx"

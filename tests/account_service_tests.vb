@@ -134,6 +134,8 @@ Public Class account_service_tests
                   Assert.Empty(service_rows("select * from mdp_approval where site_id = '340340'"))
                   Assert.Equal({"DOCUMENT|" & previous_folder, "PROFILE|" & Application.StartupPath}, folder_rows("340340").Select(Function(r) String.Join("|", r)).ToArray())
               End Sub)
+        Directory.Delete(previous_folder, True)
+        Directory.Delete(target_folder, True)
     End Sub
 
     <Fact>

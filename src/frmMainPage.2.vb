@@ -112,6 +112,7 @@ Partial Public Class frmMainPage
         web_site_tab = o_tabs.TabPages(2)
         login_tab = o_tabs.TabPages(3)
 
+        ' Mono shows a tab page only when it becomes the selected one.
         o_tabs.SelectedTab = login_tab
         Call o_tabs.TabPages.Remove(process_documents_tab)
         Call o_tabs.TabPages.Remove(setup_tab)

@@ -53,4 +53,13 @@ Module Program
         Loop
     End Sub
 
+    ' Answers a request with the given status, content type and body, and closes it.
+    Public Sub send_bytes(ByVal context As HttpListenerContext, ByVal status As Integer, ByVal content_type As String, ByVal body() As Byte)
+        context.Response.StatusCode = status
+        context.Response.ContentType = content_type
+        context.Response.ContentLength64 = body.Length
+        context.Response.OutputStream.Write(body, 0, body.Length)
+        context.Response.Close()
+    End Sub
+
 End Module

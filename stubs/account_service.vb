@@ -90,11 +90,7 @@ Public Module account_service
         End Try
 
         bytes = New UTF8Encoding(False).GetBytes(answer)
-        context.Response.StatusCode = status
-        context.Response.ContentType = content_type
-        context.Response.ContentLength64 = bytes.Length
-        context.Response.OutputStream.Write(bytes, 0, bytes.Length)
-        context.Response.Close()
+        send_bytes(context, status, content_type, bytes)
     End Sub
 
     ''' <summary>Runs sql with account.db attached as dbo, so dbo.name and name both resolve.</summary>

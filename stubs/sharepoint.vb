@@ -102,22 +102,11 @@ Public Module sharepoint_stand_in
 
         file_bytes = File.ReadAllBytes(file_path)
         Console.WriteLine("sharepoint: GET " & library & "/" & file_name & " (" & file_bytes.Length & " bytes)")
-        context.Response.StatusCode = 200
-        context.Response.ContentType = "application/octet-stream"
-        context.Response.ContentLength64 = file_bytes.Length
-        context.Response.OutputStream.Write(file_bytes, 0, file_bytes.Length)
-        context.Response.Close()
+        send_bytes(context, 200, "application/octet-stream", file_bytes)
     End Sub
 
     Private Sub send_text(ByVal context As System.Net.HttpListenerContext, ByVal status As Integer, ByVal text As String)
-        Dim text_bytes() As Byte
-
-        text_bytes = Encoding.UTF8.GetBytes(text)
-        context.Response.StatusCode = status
-        context.Response.ContentType = "text/plain; charset=utf-8"
-        context.Response.ContentLength64 = text_bytes.Length
-        context.Response.OutputStream.Write(text_bytes, 0, text_bytes.Length)
-        context.Response.Close()
+        send_bytes(context, status, "text/plain; charset=utf-8", Encoding.UTF8.GetBytes(text))
     End Sub
 #End Region
 
@@ -431,11 +420,7 @@ Public Module sharepoint_stand_in
     End Sub
 
     Private Sub send_xml(ByVal context As System.Net.HttpListenerContext, ByVal status As Integer, ByVal xml_bytes() As Byte)
-        context.Response.StatusCode = status
-        context.Response.ContentType = "text/xml; charset=utf-8"
-        context.Response.ContentLength64 = xml_bytes.Length
-        context.Response.OutputStream.Write(xml_bytes, 0, xml_bytes.Length)
-        context.Response.Close()
+        send_bytes(context, status, "text/xml; charset=utf-8", xml_bytes)
     End Sub
 #End Region
 

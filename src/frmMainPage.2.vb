@@ -52,6 +52,11 @@ Partial Public Class frmMainPage
         o_tabs_login.BackColor = tab_background_normal
         o_statusbar.BackColor = statusbar_background_normal
 
+        process_documents_tab = o_tabs.TabPages(0)
+        setup_tab = o_tabs.TabPages(1)
+        web_site_tab = o_tabs.TabPages(2)
+        login_tab = o_tabs.TabPages(3)
+
         'Process the passed parameters (if they exist)
         command_arguments = Split(Command(), ",")
         For i = 0 To command_arguments.Length - 1
@@ -107,11 +112,6 @@ Partial Public Class frmMainPage
         End If
 
         'Remove the Tabs that can't be used until after a successful LOGIN
-        process_documents_tab = o_tabs.TabPages(0)
-        setup_tab = o_tabs.TabPages(1)
-        web_site_tab = o_tabs.TabPages(2)
-        login_tab = o_tabs.TabPages(3)
-
         ' Mono shows a tab page only when it becomes the selected one.
         o_tabs.SelectedTab = login_tab
         Call o_tabs.TabPages.Remove(process_documents_tab)

@@ -47,6 +47,8 @@ Partial Public Class frmMainPage
 
     Private Sub i_site_id_LostFocus(sender As Object, e As System.EventArgs) Handles i_site_id.LostFocus, i_account_id.LostFocus, i_account_password.LostFocus
         If Me.o_login_credentials_changed.Checked = True Then
+            ' Mono focuses the tab control while a page is removed, which runs this handler again.
+            Me.o_login_credentials_changed.Checked = False
             Me.o_tabs.TabPages.Remove(Me.process_documents_tab)
             Me.o_tabs.TabPages.Remove(Me.setup_tab)
             Me.o_tabs.TabPages.Remove(Me.web_site_tab)
@@ -57,7 +59,6 @@ Partial Public Class frmMainPage
             Me.b_deactivate_2.Visible = False
             Me.b_deactivate_2_disabled.Visible = True
         End If
-        Me.o_login_credentials_changed.Checked = False
         Application.DoEvents()
     End Sub
 
@@ -72,6 +73,8 @@ Partial Public Class frmMainPage
         Dim user_pw_enc As String = ""
         Dim user_pw_dec As String = ""
 
+        ' Mono fails to move the focus off a removed tab page, so it goes to the tab control first.
+        Me.o_tabs.Focus()
         Me.o_tabs.TabPages.Remove(Me.process_documents_tab)
         Me.o_tabs.TabPages.Remove(Me.setup_tab)
         Me.o_tabs.TabPages.Remove(Me.web_site_tab)

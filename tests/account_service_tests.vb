@@ -73,9 +73,11 @@ Public Class account_service_tests
         config.Load(Path.Combine(program_folder, "SPCollector.exe.config"))
         config.SelectSingleNode("//setting[@name='webdata_url']/value").InnerText = stand_in_url & "/dbquery/dbquery_mdp.aspx"
         config.Save(Path.Combine(program_folder, "SPCollector.exe.config"))
+        write_config(account_xml("320320", "eve@example.com", "pw320"), Path.Combine(program_folder, "MDPSPCconfig.xml"))
 
         run = Process.Start(New ProcessStartInfo("mono", "SPCollector.exe /SC=" & encrypt("eve@example.com|pw320") & ",/S=320320,/I=process") With {.WorkingDirectory = program_folder, .UseShellExecute = False})
         Assert.True(run.WaitForExit(90000), "the command-line start did not end by itself")
+        Assert.Equal(0, run.ExitCode)
         Assert.Equal("eve@example.com", decrypt(saved_account("320320", Path.Combine(program_folder, "MDPSPCconfig.xml")).Element("User_ID").Value))
         Directory.Delete(program_folder, True)
     End Sub

@@ -21,7 +21,10 @@ Public Class login_tab_tests
                   SPCollector.generic_functions.get_site_id_list(config_file)
                   Assert.Equal({"100100", "200200"}, form.i_site_id.Items.Cast(Of String).ToArray())
 
+                  form.Activate()
+                  form.i_site_id.Focus()
                   form.i_site_id.SelectedItem = "200200"
+                  Assert.Same(form.login_tab, form.o_tabs.SelectedTab)
                   Assert.Equal("bob@example.com", form.i_account_id.Text)
                   Assert.Equal("secret2", form.i_account_password.Text)
                   Assert.Equal("Site 200200", form.l_site_name.Text)
@@ -38,11 +41,14 @@ Public Class login_tab_tests
         on_ui(Sub()
                   Dim form = main_form()
                   show_all_tabs(form)
-                  raise_event(form.i_account_password, "OnLostFocus")
+                  form.Activate()
+                  form.o_tabs.SelectedTab = form.login_tab
+                  form.i_account_password.Focus()
+                  form.i_account_id.Focus()
                   Assert.Equal(4, form.o_tabs.TabPages.Count)
 
                   form.i_account_id.Text = "changed@example.com"
-                  raise_event(form.i_account_id, "OnLostFocus")
+                  form.i_account_password.Focus()
                   Assert.Equal(1, form.o_tabs.TabPages.Count)
                   Assert.Same(form.login_tab, form.o_tabs.TabPages(0))
                   Assert.False(form.o_login_credentials_changed.Checked)

@@ -96,8 +96,8 @@ Module test_support
         Return SPCollector.Module1.RijndaelSimple.Decrypt(text, SPCollector.Module1.RijndaelSimple.passPhrase, SPCollector.Module1.RijndaelSimple.saltValue, SPCollector.Module1.RijndaelSimple.hashAlgorithm, SPCollector.Module1.RijndaelSimple.passwordIterations, SPCollector.Module1.RijndaelSimple.initVector, SPCollector.Module1.RijndaelSimple.keySize)
     End Function
 
-    Public Sub write_config(ByVal accounts_xml As String)
-        File.WriteAllText(config_file, "<?xml version=""1.0""?><Configuration>" & accounts_xml & "</Configuration>")
+    Public Sub write_config(ByVal accounts_xml As String, Optional ByVal file_name As String = Nothing)
+        File.WriteAllText(If(file_name, config_file), "<?xml version=""1.0""?><Configuration>" & accounts_xml & "</Configuration>")
     End Sub
 
     Public Function account_xml(ByVal site_id As String, ByVal email As String, ByVal password As String) As String

@@ -209,6 +209,7 @@ Partial Public Class frmMainPage
                 a_site_id = String.Empty
                 a_category = String.Empty
                 a_payload = String.Empty
+                a_status = String.Empty
 
                 If LCase(Path.GetExtension(f.FullName)) = ".xml" And InStr(f.FullName, "@" & i_site_id.Text & "-") Then
                     Try
@@ -236,11 +237,14 @@ Partial Public Class frmMainPage
                         End If
                     Catch ex As Exception
                         Call obreren_log(product_id & ", Remove No Category Files", "Error(3):  " & ex.ToString)
+                        no_match = -1
                     End Try
 
                     If no_match = 0 Then
                         delete_file_history(site_id, a_payload & "\" & Path.GetFileNameWithoutExtension(f.FullName), profile_folder)
-                        Kill(i_target_folder.Text & "\" & Path.GetFileNameWithoutExtension(f.FullName))
+                        If Dir(i_target_folder.Text & "\" & Path.GetFileNameWithoutExtension(f.FullName)) <> "" Then
+                            Kill(i_target_folder.Text & "\" & Path.GetFileNameWithoutExtension(f.FullName))
+                        End If
                         Kill(i_target_folder.Text & "\" & f.Name)
                         o_setup_has_changed.Checked = False
                     End If

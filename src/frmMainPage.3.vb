@@ -128,10 +128,9 @@ Partial Public Class frmMainPage
                         For Each target_file As String In Directory.GetFiles(profile_folder)
 
                             'Find the control file from the correct site id.
-                            work_value = "mdpspca_" & site_id & "_" & System.Environment.UserName.ToString & ".xml"
-                            ' Only the file name is lowercased. work_value keeps the case of
-                            ' site_id and the user name, so a match requires those parts to be
-                            ' lowercase.
+                            work_value = LCase("mdpspca_" & site_id & "_" & System.Environment.UserName.ToString & ".xml")
+                            ' Both the file name and work_value are lowercased, so the case of the
+                            ' site id and the user name does not matter.
                             If InStr(LCase(Path.GetFileName(target_file.ToString)), work_value) > 0 Then
 
                                 Dim profile_doc As New XmlDocument()
@@ -152,10 +151,27 @@ Partial Public Class frmMainPage
                                     ' Loops below stop at column_count, so rows left over from
                                     ' a longer earlier profile are not read.
                                     column_count = -1
-                                    ' Settings are not cleared between Profile nodes. Any
-                                    ' element missing from a node keeps the value read from
-                                    ' the previous node or from the previous run, including
-                                    ' the filters, credentials and Document_Removal.
+                                    ' The settings an element may leave out are cleared for
+                                    ' each Profile node, so none is kept from the previous node
+                                    ' or from the previous run.
+                                    extension = ""
+                                    view_name = ""
+                                    view_guid = ""
+                                    document_removal_flag = ""
+                                    credential_type = ""
+                                    credential_domain = ""
+                                    credential_id = ""
+                                    credential_pass = ""
+                                    filter_name_1 = ""
+                                    filter_operator_1 = ""
+                                    filter_value_1 = ""
+                                    filter_type_1 = ""
+                                    filter_reset_1 = ""
+                                    filter_name_2 = ""
+                                    filter_operator_2 = ""
+                                    filter_value_2 = ""
+                                    filter_type_2 = ""
+                                    filter_reset_2 = ""
                                     For i = 0 To profile_node.ChildNodes.Count - 1
                                         column_id = profile_node.ChildNodes.Item(i).Name.ToString
                                         If profile_node.ChildNodes.Item(i).Name.ToString = "Site" Then
@@ -558,11 +574,11 @@ Partial Public Class frmMainPage
                                                     filenum = 0
                                                     ' For an existing file "a@S1-4021.docx", work_value
                                                     ' becomes "a@S1-": the text up to and including the
-                                                    ' first "-".
+                                                    ' last "-". It is pending for the library file "a.docx".
                                                     For Each existing_file As String In Directory.GetFiles(i_target_folder.Text)
                                                         work_value = Path.GetFileNameWithoutExtension(existing_file)
-                                                        work_value = work_value.Substring(0, InStr(work_value, "-"))
-                                                        If InStr(file_name, work_value) > 0 And Path.GetExtension(file_name) = Path.GetExtension(work_value) Then
+                                                        work_value = work_value.Substring(0, InStrRev(work_value, "-"))
+                                                        If work_value = Path.GetFileNameWithoutExtension(file_name) & "@" & i_site_id.Text & "-" And Path.GetExtension(file_name) = Path.GetExtension(existing_file) Then
                                                             filenum = -1
                                                             Exit For
                                                         End If
@@ -601,28 +617,14 @@ Partial Public Class frmMainPage
                                                         ' Command() is empty only when the program was
                                                         ' started without command-line arguments, so the
                                                         ' message box appears only in interactive runs. The
-                                                        ' same rule applies at the end.
+                                                        ' same rule applies at the end. The item is left as it
+                                                        ' is, to be collected once the pending file is gone.
+                                                        pending_file = 0
                                                         If Command() = "" Then
                                                             MsgBox("This file cannot be processed.  There is a pending transaction for the same file name (" & Path.GetFileName(file_name) & ").", MsgBoxStyle.Exclamation Or MsgBoxStyle.SystemModal, "Pending File Transaction")
                                                         End If
                                                     End If
 
-                                                    If (pending_file = -1) Then
-
-                                                        If file_status = "ADD" Then
-                                                            ' The history entry is written before the download
-                                                            ' starts. A download that fails afterwards still
-                                                            ' leaves this entry in place.
-                                                            add_file_history(site_id, profile_folder, file_name, destination_file, category, item_size, item_last_modified, item_source_name)
-                                                            generic_functions.obreren_log("Document Processing", "File Add Request, File:  " & destination_file)
-                                                        End If
-
-                                                        If file_status = "UPDATE" Then
-                                                            update_file_history(file_name, destination_file, category, item_size, item_last_modified)
-                                                            generic_functions.obreren_log("Document Processing", "File Update Request, File:  " & destination_file)
-                                                        End If
-
-                                                    End If
                                                 Else
                                                     ' An unchanged item gets an empty status. It skips
                                                     ' the download and goes to the filter reset branch
@@ -630,7 +632,7 @@ Partial Public Class frmMainPage
                                                     file_status = ""
                                                 End If
 
-                                                If file_status <> "" Then
+                                                If pending_file = -1 Then
                                                     pending_document_id = String.Empty
                                                     file_changed = String.Empty
 
@@ -679,23 +681,37 @@ Partial Public Class frmMainPage
                                                         ' read returning 0 marks the end of the stream.
                                                         Dim bytes_read As Integer
                                                         'Read results
-                                                        While (True)
-                                                            ' Read the chunk of the web response into the buffer.
-                                                            bytes_read = file_stream.Read(buffer_vals, 0, 10000)
+                                                        Try
+                                                            While (True)
+                                                                ' Read the chunk of the web response into the buffer.
+                                                                bytes_read = file_stream.Read(buffer_vals, 0, 10000)
 
-                                                            ' If the response is equal to 0 you have reached the end of the file.
-                                                            If (bytes_read <= 0) Then
-                                                                Exit While
-                                                            End If
-                                                            myFSWrite.Write(buffer_vals, 0, bytes_read)
+                                                                ' If the response is equal to 0 you have reached the end of the file.
+                                                                If (bytes_read <= 0) Then
+                                                                    Exit While
+                                                                End If
+                                                                myFSWrite.Write(buffer_vals, 0, bytes_read)
 
-                                                            total_bytes_read = total_bytes_read + bytes_read
-                                                            ' Calculate the total number of bytes left to read.
-                                                            bytes_loaded = bytes_loaded - bytes_read
-                                                        End While
+                                                                total_bytes_read = total_bytes_read + bytes_read
+                                                                ' Calculate the total number of bytes left to read.
+                                                                bytes_loaded = bytes_loaded - bytes_read
+                                                            End While
+                                                        Finally
+                                                            file_stream.Close()
+                                                            myFSWrite.Close()
+                                                        End Try
 
-                                                        file_stream.Close()
-                                                        myFSWrite.Close()
+                                                        If file_status = "ADD" Then
+                                                            ' The history entry is written once the download
+                                                            ' is complete, so a failed one is tried again.
+                                                            add_file_history(site_id, profile_folder, file_name, destination_file, category, item_size, item_last_modified, item_source_name)
+                                                            generic_functions.obreren_log("Document Processing", "File Add Request, File:  " & destination_file)
+                                                        End If
+
+                                                        If file_status = "UPDATE" Then
+                                                            update_file_history(file_name, destination_file, category, item_size, item_last_modified)
+                                                            generic_functions.obreren_log("Document Processing", "File Update Request, File:  " & destination_file)
+                                                        End If
 
                                                         For Each my_column As DataColumn In my_dataset.Tables("row").Columns
                                                             item_title = item_title & _
@@ -915,7 +931,9 @@ Partial Public Class frmMainPage
                                                                 ' column exists.
                                                                 If LCase(column_list(i, 1)) = "title" Then
                                                                     detail_sequence = -1
-                                                                    If column_list(i, 3) = "" Then
+                                                                    If column_list(i, 3) = "" And file_status = "UPDATE" Then
+                                                                        work_value = mdp_file_name
+                                                                    ElseIf column_list(i, 3) = "" Then
                                                                         work_value = Path.GetFileNameWithoutExtension(file_name) & nbr_extension & Path.GetExtension(file_name)
                                                                     End If
                                                                 End If
@@ -930,7 +948,11 @@ Partial Public Class frmMainPage
                                                                 filewriter.WriteStartElement("Meta")
                                                                 filewriter.WriteAttributeString("DisplayName", "Title")
                                                                 filewriter.WriteAttributeString("StaticName", "Title")
-                                                                filewriter.WriteAttributeString("Content", Path.GetFileNameWithoutExtension(file_name) & nbr_extension & Path.GetExtension(file_name))
+                                                                If file_status = "UPDATE" Then
+                                                                    filewriter.WriteAttributeString("Content", mdp_file_name)
+                                                                Else
+                                                                    filewriter.WriteAttributeString("Content", Path.GetFileNameWithoutExtension(file_name) & nbr_extension & Path.GetExtension(file_name))
+                                                                End If
                                                                 filewriter.WriteEndElement()
                                                             End If
 
@@ -1059,7 +1081,7 @@ Partial Public Class frmMainPage
                                                         End If
 
                                                     Else
-                                                        ' Rows without ows_DocIcon get no download, no
+                                                        ' Rows without ows_DocIcon get no download, no history entry, no
                                                         ' metadata file and no filter reset.
                                                         separator = New Char() {"#"c}
                                                         Dim item_file_name As String
@@ -1067,7 +1089,7 @@ Partial Public Class frmMainPage
                                                         item_file_name = Replace(item_file_name, list_id & "/", "")
                                                     End If
 
-                                                Else
+                                                ElseIf file_status = "" Then
                                                     ' Items already sent and unchanged are reset as
                                                     ' well, so they stop matching the filter without
                                                     ' being downloaded again.
@@ -1183,8 +1205,7 @@ Partial Public Class frmMainPage
                                     'Process the document removal flag if it is active.
                                     If document_removal_flag = "Y" Then
                                         ' Only an exact "Y" turns removal on. The check runs
-                                        ' once for each profile node that has the flag,
-                                        ' including a flag carried over from a previous node.
+                                        ' once for each profile node that has the flag.
                                         generic_functions.obreren_log("Document Processing", "Document Removal Flag is on for " & category & " category.")
                                         check_for_deleted_documents()
                                     End If

@@ -209,6 +209,7 @@ Partial Public Class frmMainPage
 		Dim istr As String = ""
 		Dim mdp_file As String = ""
 		Dim FSA_history_xml As String = ""
+		Dim counter As Integer
 		Dim i, j As Integer
 		Dim root As XmlNode
 		Dim list As XmlNodeList
@@ -216,12 +217,13 @@ Partial Public Class frmMainPage
 		get_history_file(site_id, profile_folder, ofname, FSA_history_xml)
 		Dim xmlTextWriter As XmlTextWriter
 		' "newhistory.xml" is relative to the current directory. It is rebuilt in full and then
-		' copied over the real history file.
+		' copied over the real history file, only when the read finished without an exception.
 		xmlTextWriter = New XmlTextWriter("newhistory.xml", Nothing)
 		xmlTextWriter.Indentation = 2
 		xmlTextWriter.Formatting = System.Xml.Formatting.Indented
 		xmlTextWriter.WriteStartDocument()
 		xmlTextWriter.WriteStartElement("History")
+		counter = -1
 		Try
 			doc = New XmlDocument()
 			doc.Load(FSA_history_xml)
@@ -290,11 +292,14 @@ Partial Public Class frmMainPage
 			Next
 		Catch ex As Exception
 			obreren_log(product_id + ", Update File History", "Error(15):  " + ex.ToString)
+			counter = 0
 		End Try
 		xmlTextWriter.WriteEndElement()
 		xmlTextWriter.WriteEndDocument()
 		xmlTextWriter.Close()
-		FileCopy("newhistory.xml", FSA_history_xml)
+		If counter = -1 Then
+			FileCopy("newhistory.xml", FSA_history_xml)
+		End If
 		Kill("newhistory.xml")
 	End Sub
 	Private Sub delete_file_history(ByVal site_id, ByVal ofname, ByVal FSA_history_xml)

@@ -34,6 +34,7 @@ Partial Public Class frmMainPage
         writer.Indentation = 2
         writer.Formatting = Formatting.Indented
         writer.WriteStartDocument()
+        writer.WriteStartElement("File_List")
 
         Try
             Dim doc As XmlDocument = New XmlDocument()
@@ -42,7 +43,6 @@ Partial Public Class frmMainPage
 
             Dim nodeList As XmlNodeList = doc.GetElementsByTagName("File")
 
-            writer.WriteStartElement("File_List")
 
             For Each node As XmlNode In nodeList
                 Dim this_document As String = ""
@@ -88,16 +88,17 @@ Partial Public Class frmMainPage
 
 
             Next
-            writer.WriteEndElement()
-            writer.Close()
 
 
         Catch ex As Exception
             generic_functions.obreren_log(generic_functions.product_id + ", Update Download List", "Error(19):  " + ex.ToString)
 
         End Try
+        writer.WriteEndElement()
+        writer.Close()
 
-        ' The writer must be closed before this load, or the temporary file is incomplete.
+        ' The writer must be closed before this load, or the temporary file is incomplete. When
+        ' the list could not be read, as before the first download, it holds the new entry alone.
         Dim doc2 As XmlDocument = New XmlDocument()
         doc2.XmlResolver = Nothing
         doc2.Load(file2)

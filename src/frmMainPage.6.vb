@@ -66,7 +66,7 @@ Partial Public Class frmMainPage
             If found_approval = -1 Then
                 Array.Clear(xml_approval, xml_approval.GetLowerBound(0), xml_approval.Length)
                 ' Create a Writer for the XML file.
-                Dim writer As XmlTextWriter = New XmlTextWriter("newconfig.xml", Nothing)
+                Dim writer As XmlTextWriter = New XmlTextWriter(Application.StartupPath & "\newconfig.xml", Nothing)
                 ' Set the formatting property to xmlformatting.indented  
                 writer.Indentation = 2
                 writer.Formatting = Formatting.Indented
@@ -134,7 +134,7 @@ Partial Public Class frmMainPage
                                 writer.WriteElementString("Target_Folder", xml_target_folder)
                                 ' Rows are filled from 0 upward, so the first empty Category marks
                                 ' the end of this account's approvals.
-                                For j = 0 To xml_approval.Length
+                                For j = 0 To xml_approval.GetUpperBound(0)
                                     If xml_approval(j, 0) = "" Then
                                         Exit For
                                     End If
@@ -215,9 +215,9 @@ Partial Public Class frmMainPage
 
 
                 Catch ex As Exception
-                    ' A load or parse error is logged, and the closing and copying below still
-                    ' run.
+                    ' A load or parse error is logged, and the closing below still runs.
                     obreren_log(product_id & ", Save Setup", "Error(25):  " & ex.ToString)
+                    xml_ok = 0
                 End Try
 
                 ' Runs after an error too. WriteEndDocument closes any element still open, so the
@@ -227,9 +227,10 @@ Partial Public Class frmMainPage
                 writer.Close()
                 ' FileCopy and Kill are outside every Try, so a failure here ends save_setup
                 ' before any files are moved or folders recorded. After an error in the Try above,
-                ' the file written so far still replaces MDPSPCconfig.xml, holding only what was
-                ' written before the error.
-                FileCopy(Application.StartupPath & "\newconfig.xml", Application.StartupPath & "\MDPSPCconfig.xml")
+                ' MDPSPCconfig.xml is kept as it was.
+                If xml_ok = -1 Then
+                    FileCopy(Application.StartupPath & "\newconfig.xml", Application.StartupPath & "\MDPSPCconfig.xml")
+                End If
                 Kill(Application.StartupPath & "\newconfig.xml")
                 Try
                     ' An empty previous folder means there is nothing to move. Only files whose
@@ -377,6 +378,7 @@ Partial Public Class frmMainPage
                                 ' Only .xml files are read and rewritten; other files in the
                                 ' folder are left alone.
                                 If LCase(Path.GetExtension(dra.FullName)) = ".xml" Then
+                                    Dim writer_d As XmlTextWriter = Nothing
                                     Try
                                         xml_doc = New XmlDocument
                                         xml_doc.Load(dra.FullName)
@@ -463,7 +465,7 @@ Partial Public Class frmMainPage
                                                 If xml_sid = i_site_id.Text And xml_cat = i_category_approval_list.Rows(y).Cells(1).Value Then
 
                                                     ' create the start part of the doc
-                                                    Dim writer_d As XmlTextWriter = New XmlTextWriter(dra.FullName, Nothing)
+                                                    writer_d = New XmlTextWriter(dra.FullName, Nothing)
                                                     ' Set the formatting property to xmlformatting.indented  
                                                     writer_d.Indentation = 2
                                                     writer_d.Formatting = Formatting.Indented
@@ -570,6 +572,9 @@ Partial Public Class frmMainPage
                                         Next
                                     Catch ex As Exception
                                         obreren_log(product_id & ", Save Setup", "Error(26):  " & ex.ToString)
+                                        If Not writer_d Is Nothing Then
+                                            writer_d.Close()
+                                        End If
                                     End Try
 
                                 End If
@@ -585,7 +590,7 @@ Partial Public Class frmMainPage
                 ElseIf Not o_login_sw.Checked Then
                     ' Suppressed while o_login_sw is checked. The config and database writes above
                     ' have already run either way.
-                    MsgBox("The folder, " & i_target_folder.Text & ", does not exist.  Therefore no document updates were made.", MsgBoxStyle.Critical Or MsgBoxStyle.Question Or MsgBoxStyle.SystemModal, "Invalid Folder")
+                    MsgBox("The folder, " & i_target_folder.Text & ", does not exist.  Therefore no document updates were made.", MsgBoxStyle.Critical Or MsgBoxStyle.SystemModal, "Invalid Folder")
                 End If
 
             Else

@@ -17,7 +17,7 @@ Partial Public Class frmMainPage
                     obreren_log("Profile Folder", "Selected new profile folder:  " & Me.i_target_folder.Text)
                 End If
             Else
-                MsgBox("The selected folder is already in use.  Please select another folder as the target folder.", MsgBoxStyle.Question + MsgBoxStyle.SystemModal + MsgBoxStyle.Critical, "Folder Already In Use")
+                MsgBox("The selected folder is already in use.  Please select another folder as the target folder.", MsgBoxStyle.SystemModal + MsgBoxStyle.Critical, "Folder Already In Use")
             End If
         End If
 
@@ -241,19 +241,21 @@ Partial Public Class frmMainPage
             x_sql &= " order by site_id desc"
             x_sql = "SELECT dbo.mdp_product.product_name, dbo.mdp_product.version_major, dbo.mdp_product.version_minor, dbo.mdp_product.version_revision, dbo.mdp_product.release_date, dbo.mdp_product.release_type, dbo.mdp_product.active,'[" & Now.ToString & "]' as ROWDATE,'[ROWEND]' as ROWEND "
             x_sql &= "FROM dbo.mdp_user_message INNER JOIN dbo.mdp_product ON dbo.mdp_user_message.product_id = dbo.mdp_product.product_id "
-            x_sql &= "WHERE     (dbo.mdp_product.active = 'Y') and " & random_and_for_query()
+            x_sql &= "WHERE     (dbo.mdp_product.active = 'Y') and (dbo.mdp_user_message.product_id = 'SPC') and " & random_and_for_query()
             webdata_sql = x_sql
             webdata.ShowDialog()
 
-            version_major = webdata_fields(1, get_column_id("version_major"))
-            version_minor = webdata_fields(1, get_column_id("version_minor"))
-            version_revision = webdata_fields(1, get_column_id("version_revision"))
-
             version_check = 0
-            If My.Application.Info.Version.Major < version_major Then
-                version_check = -1
-            ElseIf My.Application.Info.Version.Minor < version_minor Then
-                version_check = -1
+            If webdata_rowcnt > 0 Then
+                version_major = webdata_fields(1, get_column_id("version_major"))
+                version_minor = webdata_fields(1, get_column_id("version_minor"))
+                version_revision = webdata_fields(1, get_column_id("version_revision"))
+
+                If My.Application.Info.Version.Major < version_major Then
+                    version_check = -1
+                ElseIf My.Application.Info.Version.Major = version_major And My.Application.Info.Version.Minor < version_minor Then
+                    version_check = -1
+                End If
             End If
             If version_check = -1 Then
                 If Command() = "" Then

@@ -101,7 +101,7 @@ Partial Public Class frmMainPage
                     System.Diagnostics.Process.Start("""" & "http://www.PriveLio.example/sendpw.aspx?b_submit=Y&email_address=" & Uri.EscapeDataString(i_account_id.Text) & """")
                 End If
             Else
-                MsgBox("To request your password, you must enter a valid PriveLio email Address.", vbCritical + vbSystemModal + vbQuestion, "Email Address Required")
+                MsgBox("To request your password, you must enter a valid PriveLio email Address.", vbCritical + vbSystemModal, "Email Address Required")
             End If
         Else
             MsgBox("In development mode.")

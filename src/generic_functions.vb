@@ -35,53 +35,53 @@ Public Class generic_functions
 
         '   Get rid of '' -> '
         If InStr(LCase(value), "''") > 0 Then
-            value = LCase(Replace(value, "''", "'")) ' double up apostrophe always a bad thing
+            value = Replace(value, "''", "'") ' double up apostrophe always a bad thing
         End If
         If InStr(LCase(value), "'''") > 0 Then
-            value = LCase(Replace(value, "'''", "'")) ' double up apostrophe always a bad thing
+            value = Replace(value, "'''", "'") ' double up apostrophe always a bad thing
         End If
         If InStr(LCase(value), "''''") > 0 Then
-            value = LCase(Replace(value, "''''", "'")) ' double up apostrophe always a bad thing
+            value = Replace(value, "''''", "'") ' double up apostrophe always a bad thing
         End If
 
         '   Get rid of - -> -
         If InStr(LCase(value), "--") > 0 Then
-            value = LCase(Replace(value, "--", "-")) ' sql injection attack
+            value = Replace(value, "--", "-") ' sql injection attack
         End If
 
         '   Adjust for using single apostrophes separating or condition
         If InStr(LCase(value), "' or") > 0 Then
-            value = LCase(Replace(value, "' or", " or")) ' handle single apostrophe
+            value = Replace(value, "' or", " or", , , CompareMethod.Text) ' handle single apostrophe
         End If
         If InStr(LCase(value), "'  or") > 0 Then
-            value = LCase(Replace(value, "'  or", " or")) ' handle single apostrophe
+            value = Replace(value, "'  or", " or", , , CompareMethod.Text) ' handle single apostrophe
         End If
         If InStr(LCase(value), "'   or") > 0 Then
-            value = LCase(Replace(value, "'   or", " or")) ' handle single apostrophe
+            value = Replace(value, "'   or", " or", , , CompareMethod.Text) ' handle single apostrophe
         End If
         If InStr(LCase(value), "'    or") > 0 Then
-            value = LCase(Replace(value, "'    or", " or")) ' handle single apostrophe
+            value = Replace(value, "'    or", " or", , , CompareMethod.Text) ' handle single apostrophe
         End If
         If InStr(LCase(value), "'     or") > 0 Then
-            value = LCase(Replace(value, "'     or", " or")) ' handle single apostrophe
+            value = Replace(value, "'     or", " or", , , CompareMethod.Text) ' handle single apostrophe
         End If
         If InStr(LCase(value), "'=") > 0 Then
-            value = LCase(Replace(value, "'=", "=")) ' handle single apostrophe
+            value = Replace(value, "'=", "=") ' handle single apostrophe
         End If
         If InStr(LCase(value), "' =") > 0 Then
-            value = LCase(Replace(value, "' =", " =")) ' handle single apostrophe
+            value = Replace(value, "' =", " =") ' handle single apostrophe
         End If
         If InStr(LCase(value), "'  =") > 0 Then
-            value = LCase(Replace(value, "'  =", " =")) ' handle single apostrophe
+            value = Replace(value, "'  =", " =") ' handle single apostrophe
         End If
         If InStr(LCase(value), "'   =") > 0 Then
-            value = LCase(Replace(value, "'   =", " =")) ' handle single apostrophe
+            value = Replace(value, "'   =", " =") ' handle single apostrophe
         End If
         If InStr(LCase(value), "'    =") > 0 Then
-            value = LCase(Replace(value, "'    =", " =")) ' handle single apostrophe
+            value = Replace(value, "'    =", " =") ' handle single apostrophe
         End If
         If InStr(LCase(value), "'     =") > 0 Then
-            value = LCase(Replace(value, "'     =", " =")) ' handle single apostrophe
+            value = Replace(value, "'     =", " =") ' handle single apostrophe
         End If
 
         tmp_value = LCase(Replace(value, " ", "")) ' get rid of spaces

@@ -22,6 +22,8 @@ Public Class account_service_tests
         start_stand_in()
         add_site_user("300300", "carl@example.com", "pw300", "Administrator")
         service_sql("insert into mdp_user_message (site_id, user_id, product_id, message, user_lockout, repeating, active) values ('300300', '', '', 'Maintenance on Friday', 'N', 'N', 'Y')")
+        ' A new-version message with no active product version behind it.
+        service_sql("insert into mdp_user_message (site_id, user_id, product_id, message, user_lockout, repeating, active) values ('SYSTEM', '', 'SPC', 'Upgrade soon', 'N', 'N', 'Y')")
         on_ui(Sub()
                   Dim form = main_form()
                   Dim account As XElement
@@ -98,14 +100,15 @@ Public Class account_service_tests
         Dim previous_folder As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "spc_previous_" & Guid.NewGuid().ToString("N"))).FullName
         Dim target_folder As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "spc_target_" & Guid.NewGuid().ToString("N"))).FullName
         start_stand_in()
-        File.WriteAllText(Path.Combine(previous_folder, "report@340340-1.pdf"), "pdf")
-        File.WriteAllText(Path.Combine(previous_folder, "report@340340-1.pdf.xml"), "<Document><Site_ID>340340</Site_ID><Status>READY</Status><File_Name>report@340340-1.pdf</File_Name><Category>Tax</Category><Meta DisplayName='Year' StaticName='Year' Content='2026' /></Document>")
+        File.WriteAllText(Path.Combine(previous_folder, "Q1--Report@340340-1.pdf"), "pdf")
+        File.WriteAllText(Path.Combine(previous_folder, "Q1--Report@340340-1.pdf.xml"), "<Document><Site_ID>340340</Site_ID><Status>READY</Status><File_Name>Q1--Report@340340-1.pdf</File_Name><Category>Tax</Category><Meta DisplayName='Year' StaticName='Year' Content='2026' /></Document>")
         File.WriteAllText(Path.Combine(previous_folder, "other.txt"), "not this site's")
         on_ui(Sub()
                   Dim form = main_form()
                   Dim account As XElement
                   Dim document As XDocument
-                  Directory.SetCurrentDirectory(Application.StartupPath)
+                  ' As a folder dialog may leave it.
+                  Directory.SetCurrentDirectory(Path.GetTempPath())
                   write_config(account_xml("340340", "fay@example.com", "pw340") & account_xml("341341", "gus@example.com", "pw341"))
                   show_all_tabs(form)
                   form.i_site_id.Text = "340340"
@@ -121,10 +124,10 @@ Public Class account_service_tests
                   Assert.Equal({"Tax", "Yes", "boss@example.com", "No"}, account.Element("Approval").Attributes().Select(Function(a) a.Value).ToArray())
                   Assert.Equal("gus@example.com", decrypt(saved_account("341341").Element("User_ID").Value))
                   Assert.Equal({"other.txt"}, Directory.GetFiles(previous_folder).Select(Function(f) Path.GetFileName(f)).ToArray())
-                  document = XDocument.Load(Path.Combine(target_folder, "report@340340-1.pdf.xml"))
+                  document = XDocument.Load(Path.Combine(target_folder, "Q1--Report@340340-1.pdf.xml"))
                   Assert.Equal("PENDING APPROVAL", document.Root.Element("Status").Value)
                   Assert.Equal("2026", document.Root.Element("Meta").Attribute("Content").Value)
-                  Assert.Equal({"report@340340-1.pdf", "boss@example.com", "Tax"}, service_rows("select file_name, approval_email_address, category_name from mdp_approval where site_id = '340340'").Single())
+                  Assert.Equal({"Q1-Report@340340-1.pdf", "boss@example.com", "Tax"}, service_rows("select file_name, approval_email_address, category_name from mdp_approval where site_id = '340340'").Single())
                   Assert.Equal({"DOCUMENT|" & target_folder, "PROFILE|" & Application.StartupPath}, folder_rows("340340").Select(Function(r) String.Join("|", r)).ToArray())
 
                   ' The next save updates the folder rows, and a category no longer requiring approval is READY.
@@ -132,7 +135,7 @@ Public Class account_service_tests
                   form.i_target_folder.Text = previous_folder
                   form.i_category_approval_list.Rows(0).Cells(0).Value = False
                   call_handler(form, "b_setup_update_changed_Click")
-                  Assert.Equal("READY", XDocument.Load(Path.Combine(previous_folder, "report@340340-1.pdf.xml")).Root.Element("Status").Value)
+                  Assert.Equal("READY", XDocument.Load(Path.Combine(previous_folder, "Q1--Report@340340-1.pdf.xml")).Root.Element("Status").Value)
                   Assert.Empty(service_rows("select * from mdp_approval where site_id = '340340'"))
                   Assert.Equal({"DOCUMENT|" & previous_folder, "PROFILE|" & Application.StartupPath}, folder_rows("340340").Select(Function(r) String.Join("|", r)).ToArray())
               End Sub)
@@ -146,7 +149,6 @@ Public Class account_service_tests
         on_ui(Sub()
                   Dim form = main_form()
                   Dim config_before As String
-                  Directory.SetCurrentDirectory(Application.StartupPath)
                   write_config(account_xml("350350", "hal@example.com", "pw350"))
                   config_before = File.ReadAllText(config_file)
                   form.i_site_id.Text = "350350"
@@ -161,6 +163,13 @@ Public Class account_service_tests
                   Assert.Contains("missing the required email address", message_texts.Last())
                   Assert.Equal(config_before, File.ReadAllText(config_file))
                   Assert.Empty(folder_rows("350350"))
+
+                  ' Another site's account with more approvals than the rewrite holds keeps the file as it was.
+                  write_config(account_xml("350350", "hal@example.com", "pw350") & "<Account><Site_ID>351351</Site_ID>" & String.Concat(Enumerable.Repeat("<Approval Category='Tax' Required='No' Email_Address='' Pending_Review='No' />", 102)) & "</Account>")
+                  config_before = File.ReadAllText(config_file)
+                  form.i_category_approval_list.Rows(0).Cells(2).Value = "boss@example.com"
+                  call_handler(form, "b_setup_update_changed_Click")
+                  Assert.Equal(config_before, File.ReadAllText(config_file))
               End Sub)
     End Sub
 

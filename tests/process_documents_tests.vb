@@ -22,7 +22,7 @@ Public Class process_documents_tests
 
     ' A library whose files are the items' File attributes, the DOCUMENT and PROFILE folder rows
     ' of this machine and user, and the profile control file in the PROFILE folder.
-    Private Sub set_up(ByVal items As String, Optional ByVal category As String = "Finance", Optional ByVal removal As String = "N", Optional ByVal filters As String = approved_filter)
+    Private Sub set_up(ByVal items As String, Optional ByVal category As String = "Finance", Optional ByVal removal As String = "N", Optional ByVal filters As String = approved_filter, Optional ByVal next_profile As String = "")
         start_stand_in()
         Directory.CreateDirectory(target_folder)
         Directory.CreateDirectory(profile_folder)
@@ -37,18 +37,16 @@ Public Class process_documents_tests
         File.WriteAllText(Path.Combine(profile_folder, "mdpspca_" & site & "_" & Environment.UserName & ".xml"),
             "<Profiles><Profile><Site>" & stand_in_url & "</Site><List>" & library & "</List><Category>" & category & "</Category><Source>" & library & "</Source>" &
             "<View_GUID /><Document_Removal>" & removal & "</Document_Removal><Credentials Type=""Default"" />" & filters &
-            "<Column DisplayName=""Title"" StaticName=""Title"" Type=""Text"" /></Profile></Profiles>")
+            "<Column DisplayName=""Title"" StaticName=""Title"" Type=""Text"" /></Profile>" & next_profile & "</Profiles>")
     End Sub
 
     Private Sub add_folder_row(ByVal folder As String, ByVal application As String, ByVal folder_type As String)
         service_sql("insert into mdp_client_folder (site_id, computer_id, security_id, folder, client_application, folder_type) values ('" & site & "', '" & Environment.MachineName & "', '" & Environment.UserName & "', '" & folder & "', '" & application & "', '" & folder_type & "')")
     End Sub
 
-    ' The form as a login and a setup with these categories (none pending) leave it, in the
-    ' program's folder as its start leaves it (save_setup writes newconfig.xml there).
+    ' The form as a login and a setup with these categories (none pending) leave it.
     Private Function logged_in_form(ByVal ParamArray categories() As String) As SPCollector.frmMainPage
         Dim form = main_form()
-        Environment.CurrentDirectory = Application.StartupPath
         form.i_site_id.Text = site
         form.i_account_id.Text = "ann@example.com"
         form.i_account_password.Text = "secret1"
@@ -58,8 +56,6 @@ Public Class process_documents_tests
             form.i_category_approval_list.Rows.Add(False, category, "", False)
         Next
         form.o_setup_has_changed.Checked = False
-        ' As the program starts: no Filter2 kept from an earlier run's profile.
-        form.filter_name_2 = ""
         show_all_tabs(form)
         Return form
     End Function
@@ -147,8 +143,17 @@ Public Class process_documents_tests
                   Assert.Equal({local_name}, downloads())
                   Assert.Equal("report.docx v2, longer", File.ReadAllText(Path.Combine(target_folder, local_name)))
                   Assert.Equal("UPDATE", metadata(local_name).Element("Process").Value)
+                  Assert.Equal(local_name, metadata(local_name).Elements("Meta").Single(Function(m) m.@StaticName = "Title").@Content)
                   Assert.Equal(CStr("report.docx v2, longer".Length), history().Single().@Size)
                   Assert.Equal("0", field("report.docx", "Approved"))
+
+                  ' Changed again while the last copy is still pending in the target folder: left for a later run.
+                  File.WriteAllText(library_file, "report.docx v3")
+                  approve_again("report.docx")
+                  process(form)
+                  Assert.Equal("report.docx v2, longer", File.ReadAllText(Path.Combine(target_folder, local_name)))
+                  Assert.Equal(CStr("report.docx v2, longer".Length), history().Single().@Size)
+                  Assert.Equal("1", field("report.docx", "Approved"))
               End Sub)
     End Sub
 
@@ -180,6 +185,24 @@ Public Class process_documents_tests
                   process(form)
                   Assert.Empty(Directory.GetFiles(target_folder))
                   Assert.Empty(history())
+              End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub only_files_of_a_category_left_out_or_in_error_are_deleted_not_those_without_status_or_unreadable()
+        set_up("")
+        For n = 1 To 4
+            File.WriteAllText(Path.Combine(target_folder, "error" & n & "@" & site & "-" & n & ".txt"), "")
+            File.WriteAllText(Path.Combine(target_folder, "error" & n & "@" & site & "-" & n & ".txt.xml"), "<Document><Site_ID>" & site & "</Site_ID><Status>ERROR</Status><Category>Finance</Category></Document>")
+            File.WriteAllText(Path.Combine(target_folder, "kept" & n & "@" & site & "-" & n & ".txt"), "")
+            File.WriteAllText(Path.Combine(target_folder, "kept" & n & "@" & site & "-" & n & ".txt.xml"), "<Document><Site_ID>" & site & "</Site_ID><Category>Finance</Category></Document>")
+            File.WriteAllText(Path.Combine(target_folder, "unreadable" & n & "@" & site & "-" & n & ".txt"), "")
+            File.WriteAllText(Path.Combine(target_folder, "unreadable" & n & "@" & site & "-" & n & ".txt.xml"), "<Document>")
+        Next
+        on_ui(Sub()
+                  call_handler(logged_in_form("Finance"), "b_process_documents_2_Click")
+                  Assert.Equal(16, Directory.GetFiles(target_folder).Length)
+                  Assert.Empty(Directory.GetFiles(target_folder, "error*"))
               End Sub)
     End Sub
 
@@ -231,6 +254,20 @@ Public Class process_documents_tests
                   Assert.Equal({"Eq", "1", "0", "Neq", "1", "1"}, {form.filter_operator_1, form.filter_value_1, form.filter_reset_1, form.filter_operator_2, form.filter_value_2, form.filter_reset_2})
                   Assert.Equal({"0", "1"}, {field("a.docx", "Approved"), field("a.docx", "Archived")})
                   Assert.Equal({"1", "1"}, {field("b.docx", "Approved"), field("b.docx", "Archived")})
+              End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub a_second_profile_without_filter2_does_not_keep_the_first_ones()
+        start_stand_in()
+        set_up("<Item ID=""1"" File=""a.docx""><Field Name=""Approved"">1</Field><Field Name=""Archived"">0</Field></Item>" &
+               "<Item ID=""2"" File=""b.docx""><Field Name=""Approved"">1</Field><Field Name=""Archived"">1</Field></Item>",
+               filters:=approved_filter & "<Filter2 Column=""Archived"" Operator=""equal"" Column_Value=""n"" Column_Type=""Boolean"" Reset_Value=""y"" />",
+               next_profile:="<Profile><Site>" & stand_in_url & "</Site><List>" & library & "</List><Category>Finance</Category><Source>" & library & "</Source>" & approved_filter & "</Profile>")
+        on_ui(Sub()
+                  process(logged_in_form("Finance"))
+                  Assert.Equal({"a@", "b@"}, downloads().Select(Function(f) f.Substring(0, 2)).ToArray())
+                  Assert.Equal({"0", "1"}, {field("b.docx", "Approved"), field("b.docx", "Archived")})
               End Sub)
     End Sub
 

@@ -43,7 +43,6 @@ Partial Public Class frmMainPage
 
             Dim nodeList As XmlNodeList = doc.GetElementsByTagName("File")
 
-
             For Each node As XmlNode In nodeList
                 Dim this_document As String = ""
                 Dim this_source As String = ""

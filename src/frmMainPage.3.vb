@@ -931,10 +931,12 @@ Partial Public Class frmMainPage
                                                                 ' column exists.
                                                                 If LCase(column_list(i, 1)) = "title" Then
                                                                     detail_sequence = -1
-                                                                    If column_list(i, 3) = "" And file_status = "UPDATE" Then
-                                                                        work_value = mdp_file_name
-                                                                    ElseIf column_list(i, 3) = "" Then
-                                                                        work_value = Path.GetFileNameWithoutExtension(file_name) & nbr_extension & Path.GetExtension(file_name)
+                                                                    If column_list(i, 3) = "" Then
+                                                                        If file_status = "UPDATE" Then
+                                                                            work_value = mdp_file_name
+                                                                        Else
+                                                                            work_value = Path.GetFileNameWithoutExtension(file_name) & nbr_extension & Path.GetExtension(file_name)
+                                                                        End If
                                                                     End If
                                                                 End If
                                                                 filewriter.WriteAttributeString("Content", work_value)

@@ -267,12 +267,12 @@ Public Class generic_functions
                     ' Get user id (uid)
                     ' --------------------------------------
                     uid = tmp_uid ' encrypted uid
-                    uid = Module1.RijndaelSimple.Decrypt(uid, Module1.RijndaelSimple.passPhrase, Module1.RijndaelSimple.saltValue, Module1.RijndaelSimple.hashAlgorithm, Module1.RijndaelSimple.passwordIterations, Module1.RijndaelSimple.initVector, Module1.RijndaelSimple.keySize)
+                    uid = encryption_functions.RijndaelSimple.Decrypt(uid, encryption_functions.RijndaelSimple.passPhrase, encryption_functions.RijndaelSimple.saltValue, encryption_functions.RijndaelSimple.hashAlgorithm, encryption_functions.RijndaelSimple.passwordIterations, encryption_functions.RijndaelSimple.initVector, encryption_functions.RijndaelSimple.keySize)
                     '--------------------------------------
                     ' Get user password (upwd)
                     '--------------------------------------
                     upwd = tmp_upwd ' encrypted upwd
-                    upwd = Module1.RijndaelSimple.Decrypt(upwd, Module1.RijndaelSimple.passPhrase, Module1.RijndaelSimple.saltValue, Module1.RijndaelSimple.hashAlgorithm, Module1.RijndaelSimple.passwordIterations, Module1.RijndaelSimple.initVector, Module1.RijndaelSimple.keySize)
+                    upwd = encryption_functions.RijndaelSimple.Decrypt(upwd, encryption_functions.RijndaelSimple.passPhrase, encryption_functions.RijndaelSimple.saltValue, encryption_functions.RijndaelSimple.hashAlgorithm, encryption_functions.RijndaelSimple.passwordIterations, encryption_functions.RijndaelSimple.initVector, encryption_functions.RijndaelSimple.keySize)
                     '-----------------------------------------
                     Exit For
                 End If
@@ -374,8 +374,6 @@ Public Class generic_functions
         Dim flag As Integer
         Dim errstr As String
         Dim sql As String
-        Dim rowdata As String = ""
-        Dim rowend As String = ""
         flag = 0
 
         If Len(folder) = 3 Then
@@ -428,9 +426,9 @@ Public Class generic_functions
         sql = "SELECT *,'[" & Now() & "]' as ROWDATE,'[ROWEND]' as ROWEND "
         sql = sql & "from obreren_client_folder "
         sql = sql & "where site_id <> '[SID]'"
-        sql = sql & "and computer_id = '" & Environment.MachineName.ToString & "' "
+        sql = sql & "and computer_id = '" & Environment.MachineName & "' "
         sql = sql & "and client_application = 'SPC' "
-        sql = sql & "and folder_type = '" & "DOCUMENT" & "' "
+        sql = sql & "and folder_type = 'DOCUMENT' "
         sql = sql & "and folder = '" & Replace(folder, "'", "''") & "' "
         sql = sql & "and " & random_and_for_query()
         webdata_functions.webdata_sql = sql

@@ -89,11 +89,11 @@ Module test_support
     End Sub
 
     Public Function encrypt(ByVal text As String) As String
-        Return SPCollector.Module1.RijndaelSimple.Encrypt(text, SPCollector.Module1.RijndaelSimple.passPhrase, SPCollector.Module1.RijndaelSimple.saltValue, SPCollector.Module1.RijndaelSimple.hashAlgorithm, SPCollector.Module1.RijndaelSimple.passwordIterations, SPCollector.Module1.RijndaelSimple.initVector, SPCollector.Module1.RijndaelSimple.keySize)
+        Return SPCollector.encryption_functions.RijndaelSimple.Encrypt(text, SPCollector.encryption_functions.RijndaelSimple.passPhrase, SPCollector.encryption_functions.RijndaelSimple.saltValue, SPCollector.encryption_functions.RijndaelSimple.hashAlgorithm, SPCollector.encryption_functions.RijndaelSimple.passwordIterations, SPCollector.encryption_functions.RijndaelSimple.initVector, SPCollector.encryption_functions.RijndaelSimple.keySize)
     End Function
 
     Public Function decrypt(ByVal text As String) As String
-        Return SPCollector.Module1.RijndaelSimple.Decrypt(text, SPCollector.Module1.RijndaelSimple.passPhrase, SPCollector.Module1.RijndaelSimple.saltValue, SPCollector.Module1.RijndaelSimple.hashAlgorithm, SPCollector.Module1.RijndaelSimple.passwordIterations, SPCollector.Module1.RijndaelSimple.initVector, SPCollector.Module1.RijndaelSimple.keySize)
+        Return SPCollector.encryption_functions.RijndaelSimple.Decrypt(text, SPCollector.encryption_functions.RijndaelSimple.passPhrase, SPCollector.encryption_functions.RijndaelSimple.saltValue, SPCollector.encryption_functions.RijndaelSimple.hashAlgorithm, SPCollector.encryption_functions.RijndaelSimple.passwordIterations, SPCollector.encryption_functions.RijndaelSimple.initVector, SPCollector.encryption_functions.RijndaelSimple.keySize)
     End Function
 
     Public Sub write_config(ByVal accounts_xml As String, Optional ByVal file_name As String = Nothing)

@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Security.Cryptography
 Imports System.Text
 
-Module Module1
+Module encryption_functions
 
     ' ----------------------------------------------
     ' Symmetric encryption of the saved account details, the command-line

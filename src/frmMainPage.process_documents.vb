@@ -14,15 +14,14 @@ Partial Public Class frmMainPage
     Private Sub process_documents()
         Dim nbr_extension As String
         Dim destination_file As String
-        Dim extension As String = ""
+        Dim approval_email_address As String = ""
         Dim credential_name As String = ""
         Dim document_removal_flag As String = ""
-        Dim item_hash As String = ""
-        Dim file_changed As String = String.Empty
-        Dim pending_document_id As String = String.Empty
+        Dim item_id As String = ""
+        Dim document_icon As String = String.Empty
         Dim credential_domain As String = ""
         Dim item_last_modified As String
-        Dim filenum As Integer
+        Dim match_found As Integer
         Dim item_source_name As String
         Dim item_size As String
         Dim source_file_path As String
@@ -35,7 +34,7 @@ Partial Public Class frmMainPage
         Dim credential_id As String = ""
         Dim mdp_file_name As String = ""
         Dim credential_pass As String = ""
-        Dim webdata_no_mdp_category As Integer
+        Dim new_category_added As Integer
         Dim pending_review As Integer
         Dim site_id As String = ""
         Dim sql As String
@@ -43,7 +42,6 @@ Partial Public Class frmMainPage
         Dim folder_filter As String = ""
         Dim work_value As String
         Dim filter_value As String = ""
-        Dim column_id As String
         Dim site_url As String = ""
         Dim credential_value As String = ""
         Dim view_guid As String = ""
@@ -107,7 +105,7 @@ Partial Public Class frmMainPage
             ' Both are flags, where -1 (True in VB) means set. They are read only after all
             ' folders have been processed, to choose the closing message.
             pending_review = 0
-            webdata_no_mdp_category = 0
+            new_category_added = 0
 
             'Process the remainder of the webdata records (one for each category folder).
             For k = 0 To last_folder
@@ -154,7 +152,7 @@ Partial Public Class frmMainPage
                                     ' The settings an element may leave out are cleared for
                                     ' each Profile node, so none is kept from the previous node
                                     ' or from the previous run.
-                                    extension = ""
+                                    approval_email_address = ""
                                     view_name = ""
                                     view_guid = ""
                                     document_removal_flag = ""
@@ -173,7 +171,6 @@ Partial Public Class frmMainPage
                                     filter_type_2 = ""
                                     filter_reset_2 = ""
                                     For i = 0 To profile_node.ChildNodes.Count - 1
-                                        column_id = profile_node.ChildNodes.Item(i).Name.ToString
                                         If profile_node.ChildNodes.Item(i).Name.ToString = "Site" Then
                                             site_url = profile_node.ChildNodes.Item(i).InnerText
                                         End If
@@ -184,10 +181,9 @@ Partial Public Class frmMainPage
                                             category = profile_node.ChildNodes.Item(i).InnerText
                                         End If
                                         If profile_node.ChildNodes.Item(i).Name.ToString = "Approval_Email_Address" Then
-                                            ' The approval address is kept in extension. Whether
-                                            ' it is empty decides the first and third arguments
-                                            ' when a new category is added below.
-                                            extension = profile_node.ChildNodes.Item(i).InnerText
+                                            ' Whether it is empty decides the first and third
+                                            ' arguments when a new category is added below.
+                                            approval_email_address = profile_node.ChildNodes.Item(i).InnerText
                                         End If
                                         If profile_node.ChildNodes.Item(i).Name.ToString = "Source" Then
                                             source = profile_node.ChildNodes.Item(i).InnerText
@@ -305,10 +301,9 @@ Partial Public Class frmMainPage
                                     Next
 
                                     'Determine whether the category is already in the approval list.
-                                    filenum = 0
-                                    ' filenum is reused here as a found flag. The scan stops
-                                    ' at the first row matching the category, so rows after it
-                                    ' are not checked for the pending flag.
+                                    match_found = 0
+                                    ' The scan stops at the first row matching the category,
+                                    ' so rows after it are not checked for the pending flag.
                                     For j = 0 To i_category_approval_list.RowCount - 1
                                         ' A checked cell in column 3 of any row scanned so far
                                         ' sets pending_review for the closing message.
@@ -316,7 +311,7 @@ Partial Public Class frmMainPage
                                             pending_review = -1
                                         End If
                                         If i_category_approval_list.Rows(j).Cells(1).Value = category Then
-                                            filenum = -1
+                                            match_found = -1
                                             Exit For
                                         End If
                                     Next
@@ -324,14 +319,14 @@ Partial Public Class frmMainPage
                                     ' A category not yet in the grid is added with a generated
                                     ' email and sets the flag that selects the "new category"
                                     ' message at the end.
-                                    If filenum = 0 Then
-                                        If extension <> "" Then
-                                            add_category_to_list("Yes", category, extension, "Yes")
+                                    If match_found = 0 Then
+                                        If approval_email_address <> "" Then
+                                            add_category_to_list("Yes", category, approval_email_address, "Yes")
                                         Else
                                             add_category_to_list("No", category, "", "Yes")
                                         End If
                                         create_category_email(category)
-                                        webdata_no_mdp_category = -1
+                                        new_category_added = -1
                                     End If
 
                                     'Get a list of all files from the document library.
@@ -450,7 +445,6 @@ Partial Public Class frmMainPage
                                                 filter_value = ""
                                             End If
 
-                                            column_id = site_url
 
                                             my_query.InnerXml = filter_value
 
@@ -571,7 +565,7 @@ Partial Public Class frmMainPage
 
                                                 If pending_file = -1 Then
 
-                                                    filenum = 0
+                                                    match_found = 0
                                                     ' For an existing file "a@S1-4021.docx", work_value
                                                     ' becomes "a@S1-": the text up to and including the
                                                     ' last "-". It is pending for the library file "a.docx".
@@ -579,12 +573,12 @@ Partial Public Class frmMainPage
                                                         work_value = Path.GetFileNameWithoutExtension(existing_file)
                                                         work_value = work_value.Substring(0, InStrRev(work_value, "-"))
                                                         If work_value = Path.GetFileNameWithoutExtension(file_name) & "@" & i_site_id.Text & "-" And Path.GetExtension(file_name) = Path.GetExtension(existing_file) Then
-                                                            filenum = -1
+                                                            match_found = -1
                                                             Exit For
                                                         End If
                                                     Next
 
-                                                    If filenum = 0 Then
+                                                    If match_found = 0 Then
                                                         If file_status = "UPDATE" Then
 
                                                             ' An update reuses the local name recorded in the
@@ -633,25 +627,24 @@ Partial Public Class frmMainPage
                                                 End If
 
                                                 If pending_file = -1 Then
-                                                    pending_document_id = String.Empty
-                                                    file_changed = String.Empty
+                                                    document_icon = String.Empty
 
                                                     Try
                                                         ' A missing ows_DocIcon column is logged as Error(7)
                                                         ' and leaves the id empty, which sends the row to
                                                         ' the branch without a download.
-                                                        pending_document_id = myrow.Item("ows_DocIcon").ToString()
+                                                        document_icon = myrow.Item("ows_DocIcon").ToString()
                                                     Catch ex As Exception
                                                         generic_functions.obreren_log(product_id & ", Process Documents", "Error(7):  " & ex.ToString)
-                                                        pending_document_id = String.Empty
+                                                        document_icon = String.Empty
                                                     End Try
                                                     Console.WriteLine(file_name)
 
-                                                    If pending_document_id.Length > 0 Then
+                                                    If document_icon.Length > 0 Then
 
                                                         ' ows_ID is the list item ID. It identifies the item
                                                         ' in the single-item query and in the reset batch.
-                                                        item_hash = myrow.Item("ows_ID").ToString()
+                                                        item_id = myrow.Item("ows_ID").ToString()
 
                                                         ' The download uses the same credential rule as the
                                                         ' list service calls.
@@ -669,9 +662,6 @@ Partial Public Class frmMainPage
                                                         Dim file_stream As Stream = response.GetResponseStream()
                                                         ' Buffer used to read the data from the file.
                                                         Dim buffer_vals(100000) As [Byte]
-                                                        ' Load the current bytes to be written.
-                                                        Dim bytes_loaded As Integer = Convert.ToInt32(buffer_vals.Length)
-                                                        Dim total_bytes_read As Integer = 0
 
                                                         ' FileMode.Create replaces any existing file with
                                                         ' the same name.
@@ -692,9 +682,6 @@ Partial Public Class frmMainPage
                                                                 End If
                                                                 myFSWrite.Write(buffer_vals, 0, bytes_read)
 
-                                                                total_bytes_read = total_bytes_read + bytes_read
-                                                                ' Calculate the total number of bytes left to read.
-                                                                bytes_loaded = bytes_loaded - bytes_read
                                                             End While
                                                         Finally
                                                             file_stream.Close()
@@ -761,7 +748,7 @@ Partial Public Class frmMainPage
                                                             ' Selects this single item by its ID. Its attributes
                                                             ' supply the custom column values for the metadata
                                                             ' file.
-                                                            id_query = "<Where><Eq><FieldRef Name='ID' /><Value Type='Text'>" & item_hash & "</Value></Eq></Where>"
+                                                            id_query = "<Where><Eq><FieldRef Name='ID' /><Value Type='Text'>" & item_id & "</Value></Eq></Where>"
                                                             id_query = id_query & "<OrderBy><FieldRef Name='ID'/></OrderBy>"
 
                                                             query.InnerXml = id_query
@@ -807,15 +794,14 @@ Partial Public Class frmMainPage
                                                                                     source_file_path = myrow2.Value
                                                                                     source_file_path = source_file_path.Substring(InStr(source_file_path, "#"))
                                                                                 End If
-                                                                                filenum = 0
+                                                                                match_found = 0
                                                                                 For column = 0 To column_count
-                                                                                    column_id = LCase(column_list(column, 1))
                                                                                     ' An attribute is matched to "ows_" plus the
                                                                                     ' column's static name, without regard to case. Only
                                                                                     ' the first matching column receives the value.
                                                                                     If LCase(myrow2.Name) = "ows_" & LCase(column_list(column, 1)) Then
                                                                                         column_list(column, 3) = myrow2.Value
-                                                                                        filenum = -1
+                                                                                        match_found = -1
                                                                                         Exit For
                                                                                     End If
                                                                                 Next
@@ -915,7 +901,7 @@ Partial Public Class frmMainPage
                                                             filewriter.WriteElementString("Display", "Y")
                                                             filewriter.WriteElementString("Active", "Y")
 
-                                                            Dim detail_sequence As Integer = 0
+                                                            Dim title_found As Integer = 0
                                                             For i = 0 To column_count
                                                                 filewriter.WriteStartElement("Meta")
                                                                 filewriter.WriteAttributeString("DisplayName", column_list(i, 0))
@@ -927,10 +913,9 @@ Partial Public Class frmMainPage
                                                                     work_value = work_value.Substring(InStr(work_value, "#"))
                                                                 End If
                                                                 ' An empty Title column is filled with the local
-                                                                ' file name. detail_sequence records that a Title
-                                                                ' column exists.
+                                                                ' file name.
                                                                 If LCase(column_list(i, 1)) = "title" Then
-                                                                    detail_sequence = -1
+                                                                    title_found = -1
                                                                     If column_list(i, 3) = "" Then
                                                                         If file_status = "UPDATE" Then
                                                                             work_value = mdp_file_name
@@ -946,7 +931,7 @@ Partial Public Class frmMainPage
 
                                                             ' When no profile column is Title, a Title entry
                                                             ' holding the local file name is still written.
-                                                            If detail_sequence = 0 Then
+                                                            If title_found = 0 Then
                                                                 filewriter.WriteStartElement("Meta")
                                                                 filewriter.WriteAttributeString("DisplayName", "Title")
                                                                 filewriter.WriteAttributeString("StaticName", "Title")
@@ -1047,12 +1032,12 @@ Partial Public Class frmMainPage
                                                                 If filter_name_2 <> "" And filter_reset_2 <> "" Then
 
                                                                     filter_value = "<Method ID='0' Cmd='Update'>"
-                                                                    filter_value = filter_value & "<Field Name='ID' Type='Counter'>" & item_hash & "</Field>"
+                                                                    filter_value = filter_value & "<Field Name='ID' Type='Counter'>" & item_id & "</Field>"
                                                                     filter_value = filter_value & "<Field Name='" & filter_name_1 & "'>" & filter_reset_1 & "</Field>"
                                                                     filter_value = filter_value & "</Method>"
 
                                                                     filter_value = filter_value & "<Method ID='1' Cmd='Update'>"
-                                                                    filter_value = filter_value & "<Field Name='ID' Type='Counter'>" & item_hash & "</Field>"
+                                                                    filter_value = filter_value & "<Field Name='ID' Type='Counter'>" & item_id & "</Field>"
                                                                     filter_value = filter_value & "<Field Name='" & _
                                                                  filter_name_2 & _
                                                                  "'>" & _
@@ -1061,7 +1046,7 @@ Partial Public Class frmMainPage
                                                                     filter_value = filter_value & "</Method>"
                                                                 Else
                                                                     filter_value = "<Method ID='0' Cmd='Update'>"
-                                                                    filter_value = filter_value & "<Field Name='ID' Type='Counter'>" & item_hash & "</Field>"
+                                                                    filter_value = filter_value & "<Field Name='ID' Type='Counter'>" & item_id & "</Field>"
                                                                     filter_value = filter_value & "<Field Name='" & _
                                                                  filter_name_1 & _
                                                                  "'>" & _
@@ -1085,10 +1070,6 @@ Partial Public Class frmMainPage
                                                     Else
                                                         ' Rows without ows_DocIcon get no download, no history entry, no
                                                         ' metadata file and no filter reset.
-                                                        separator = New Char() {"#"c}
-                                                        Dim item_file_name As String
-                                                        item_file_name = myrow.Item("ows_FileRef").Split(separator)(1).ToString()
-                                                        item_file_name = Replace(item_file_name, list_id & "/", "")
                                                     End If
 
                                                 ElseIf file_status = "" Then
@@ -1096,7 +1077,7 @@ Partial Public Class frmMainPage
                                                     ' well, so they stop matching the filter without
                                                     ' being downloaded again.
                                                     If filter_name_1 <> "" Then
-                                                        item_hash = myrow.Item("ows_ID").ToString()
+                                                        item_id = myrow.Item("ows_ID").ToString()
 
                                                         'Change the value of the approval field so that the item is no longer processed.
                                                         Dim myList2 As WSLists.Lists
@@ -1161,12 +1142,12 @@ Partial Public Class frmMainPage
                                                             If filter_name_2 <> "" And filter_reset_2 <> "" Then
 
                                                                 filter_value = "<Method ID='0' Cmd='Update'>"
-                                                                filter_value = filter_value & "<Field Name='ID' Type='Counter'>" & item_hash & "</Field>"
+                                                                filter_value = filter_value & "<Field Name='ID' Type='Counter'>" & item_id & "</Field>"
                                                                 filter_value = filter_value & "<Field Name='" & filter_name_1 & "'>" & filter_reset_1 & "</Field>"
                                                                 filter_value = filter_value & "</Method>"
 
                                                                 filter_value = filter_value & "<Method ID='1' Cmd='Update'>"
-                                                                filter_value = filter_value & "<Field Name='ID' Type='Counter'>" & item_hash & "</Field>"
+                                                                filter_value = filter_value & "<Field Name='ID' Type='Counter'>" & item_id & "</Field>"
                                                                 filter_value = filter_value & "<Field Name='" & _
                                                              filter_name_2 & _
                                                              "'>" & _
@@ -1175,7 +1156,7 @@ Partial Public Class frmMainPage
                                                                 filter_value = filter_value & "</Method>"
                                                             Else
                                                                 filter_value = "<Method ID='0' Cmd='Update'>"
-                                                                filter_value = filter_value & "<Field Name='ID' Type='Counter'>" & item_hash & "</Field>"
+                                                                filter_value = filter_value & "<Field Name='ID' Type='Counter'>" & item_id & "</Field>"
                                                                 filter_value = filter_value & "<Field Name='" & _
                                                              filter_name_1 & _
                                                              "'>" & _
@@ -1233,7 +1214,7 @@ Partial Public Class frmMainPage
             If Command() = "" Then
                 ' The new-category message takes precedence. The pending-review message is
                 ' shown only when no category was added in this run.
-                If webdata_no_mdp_category = -1 Then
+                If new_category_added = -1 Then
                     MsgBox("A new document category has been added and has a PENDING REVIEW status." & vbCrLf & vbCrLf & "Documents in categories that are 'PENDING REVIEW' will not be processed until the pending option is unchecked on the 'Setup' tab.", MsgBoxStyle.Exclamation Or MsgBoxStyle.SystemModal, "New Category Is Pending Review")
                 ElseIf pending_review = -1 Then
                     MsgBox("One or more document categories are in 'PENDING REVIEW' state and need to be approved." & vbCrLf & vbCrLf & "Documents in categories that are PENDING REVIEW will not be processed until the pending option is unchecked on the 'Setup' tab.", MsgBoxStyle.Exclamation Or MsgBoxStyle.SystemModal, "Category Pending Review")

@@ -69,9 +69,9 @@ Partial Public Class frmMainPage
     Private Sub i_site_id_SelectedIndexChanged(sender As System.Object, e As System.EventArgs) Handles i_site_id.SelectedIndexChanged
 
         Dim target_site_id As String = ""
-        Dim user_id As String = ""
-        Dim user_pw_enc As String = ""
-        Dim user_pw_dec As String = ""
+        Dim site_name As String = ""
+        Dim account_id As String = ""
+        Dim account_password As String = ""
 
         ' Mono fails to move the focus off a removed tab page, so it goes to the tab control first.
         Me.o_tabs.Focus()
@@ -88,11 +88,11 @@ Partial Public Class frmMainPage
         Me.b_deactivate_2.Visible = False
         Me.b_deactivate_2_disabled.Visible = True
         target_site_id = Me.i_site_id.Text
-        get_user_id_and_password(target_site_id, user_id, user_pw_enc, user_pw_dec)
-        If user_pw_enc <> "" And user_pw_dec <> "" Then
-            Me.l_site_name.Text = user_id
-            Me.i_account_id.Text = user_pw_enc
-            Me.i_account_password.Text = user_pw_dec
+        get_user_id_and_password(target_site_id, site_name, account_id, account_password)
+        If account_id <> "" And account_password <> "" Then
+            Me.l_site_name.Text = site_name
+            Me.i_account_id.Text = account_id
+            Me.i_account_password.Text = account_password
         Else
             MsgBox("No account information found for the specified site id.", MsgBoxStyle.OkOnly, "No Account Information")
         End If
@@ -236,9 +236,6 @@ Partial Public Class frmMainPage
             user_id = webdata_fields(1, get_column_id("user_id"))
             target_repeating = webdata_fields(1, get_column_id("repeating"))
 
-            '----- site message
-            x_sql = "SELECT *,'[" & Now.ToString & "]' as ROWDATE,'[ROWEND]' as ROWEND from mdp_user_message where site_id in ('SYSTEM','[SID]') and active = 'Y' and product_id = 'SPC' and " & random_and_for_query()
-            x_sql &= " order by site_id desc"
             x_sql = "SELECT dbo.mdp_product.product_name, dbo.mdp_product.version_major, dbo.mdp_product.version_minor, dbo.mdp_product.version_revision, dbo.mdp_product.release_date, dbo.mdp_product.release_type, dbo.mdp_product.active,'[" & Now.ToString & "]' as ROWDATE,'[ROWEND]' as ROWEND "
             x_sql &= "FROM dbo.mdp_user_message INNER JOIN dbo.mdp_product ON dbo.mdp_user_message.product_id = dbo.mdp_product.product_id "
             x_sql &= "WHERE     (dbo.mdp_product.active = 'Y') and (dbo.mdp_user_message.product_id = 'SPC') and " & random_and_for_query()
@@ -298,13 +295,10 @@ Partial Public Class frmMainPage
         Dim target_account_pw As String
         Dim target_account_pw_enc As String
         Dim site_id As String
-        Dim target_column As Integer
+        Dim site_name_found As Integer
         Dim x_sql As String
-        Dim root As System.Xml.XmlNode
-        Dim base As System.Xml.XmlNode
-        Dim element_account As System.Xml.XmlElement
+        Dim element_site_id As System.Xml.XmlElement
         Dim element_site_name As System.Xml.XmlElement
-        Dim target_site_name As String
         Dim element_user_id_enc As System.Xml.XmlElement
         Dim element_user_pw_enc As System.Xml.XmlElement
         Dim element_target_folder As System.Xml.XmlElement
@@ -385,16 +379,15 @@ Partial Public Class frmMainPage
                     x_xml_MDPSPC_config.Load(Application.StartupPath & "\MDPSPCconfig.xml")
 
                     x_account_root = x_xml_MDPSPC_config.DocumentElement
-                    base = x_xml_MDPSPC_config.SelectSingleNode("Configuration")
                     x_account_element = x_xml_MDPSPC_config.CreateElement("Account")
-                    element_account = x_xml_MDPSPC_config.CreateElement("Site_ID")
+                    element_site_id = x_xml_MDPSPC_config.CreateElement("Site_ID")
                     element_site_name = x_xml_MDPSPC_config.CreateElement("Site_Name")
                     element_user_id_enc = x_xml_MDPSPC_config.CreateElement("User_ID")
                     element_user_pw_enc = x_xml_MDPSPC_config.CreateElement("User_Password")
                     element_target_folder = x_xml_MDPSPC_config.CreateElement("Target_Folder")
 
-                    element_account.InnerText = Me.i_site_id.Text
-                    x_account_element.AppendChild(element_account)
+                    element_site_id.InnerText = Me.i_site_id.Text
+                    x_account_element.AppendChild(element_site_id)
                     element_site_name.InnerText = Me.l_site_name.Text
                     x_account_element.AppendChild(element_site_name)
                     element_user_id_enc.InnerText = target_account_id_enc
@@ -415,8 +408,7 @@ Partial Public Class frmMainPage
                             End If
                             If current_account = Me.i_site_id.Text Then
                                 If account_element.ChildNodes.Item(x).Name.ToString = "Site_Name" Then
-                                    target_site_name = account_element.ChildNodes.Item(x).InnerText
-                                    target_column = -1
+                                    site_name_found = -1
                                 End If
                                 If account_element.ChildNodes.Item(x).Name.ToString = "User_ID" Then
                                     account_element.ChildNodes.Item(x).InnerText = target_account_id_enc
@@ -426,18 +418,17 @@ Partial Public Class frmMainPage
                                 End If
                             End If
                         Next
-                        target_column = 0
+                        site_name_found = 0
                         For y = 0 To account_element.ChildNodes.Count - 1
                             If account_element.ChildNodes.Item(y).Name.ToString = "Site_Name" Then
-                                target_column = -1
+                                site_name_found = -1
                                 Exit For
                             End If
                         Next
                         If current_account = Me.i_site_id.Text Then
-                            If target_column = 0 Then
+                            If site_name_found = 0 Then
                                 element_site_name = x_xml_MDPSPC_config.CreateElement("Site_Name")
                                 element_site_name.InnerText = Me.l_site_name.Text
-                                root = x_xml_MDPSPC_config.DocumentElement
                                 account_element.InsertAfter(element_site_name, account_element.ChildNodes.Item(account_element.ChildNodes.Count))
                             End If
                         End If

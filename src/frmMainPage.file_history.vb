@@ -6,11 +6,11 @@ Partial Public Class frmMainPage
 #Region "Category Email"
 	Private Sub create_category_email(ByVal category As Object)
 		Dim sql As String
-		Dim a, b As String
+		Dim email_address, message_body As String
 
 		' The '[SID]' token is written literally. This method never puts the site id into the SQL
 		' itself.
-		sql = "SELECT *," & "'" & "[" & Now & "]" & "' as ROWDATE," & "'" & "[ROWEND]" & "' as ROWEND" & " from epe_email_messages "
+		sql = "SELECT *,'[" & Now & "]' as ROWDATE,'[ROWEND]' as ROWEND from epe_email_messages "
 		sql += "where site_id = '[SID]' "
 		sql += "and subject = 'PriveLio.com - A New Category Pending Review/Approval' "
 		' Quotes in the category are doubled so that it stays inside the SQL literal. The LIKE
@@ -32,17 +32,17 @@ Partial Public Class frmMainPage
 			' is used as the address.
 			If i_account_id.Text = "demo1@demo-vendor.example" _
 			Or i_account_id.Text = "demo2@demo-vendor.example" Then
-				a = "5555550123@vtext.com"
+				email_address = "5555550123@vtext.com"
 			Else
-				a = i_account_id.Text
+				email_address = i_account_id.Text
 			End If
-			b = "The following MDP category needs to be reviewed and updated:  " & category & "<p>"
-			b += "To approve the category, log into your RalneTra.com SharePoint Collector Application for this category."
+			message_body = "The following MDP category needs to be reviewed and updated:  " & category & "<p>"
+			message_body += "To approve the category, log into your RalneTra.com SharePoint Collector Application for this category."
 
-			sql += "'" & Replace(a, "'", "''") & "', "
+			sql += "'" & Replace(email_address, "'", "''") & "', "
 			sql += "'HTML',"
 			sql += "'" & subject & "',"
-			sql += "'" & Replace(b, "'", "''") & "', "
+			sql += "'" & Replace(message_body, "'", "''") & "', "
 			sql += "'', "
 			sql += "'', "
 			sql += "'C', "
@@ -65,8 +65,8 @@ Partial Public Class frmMainPage
 	''' </summary>
 	Private Sub check_file_history(ByVal site_id As Object, ByVal srcfle As Object, ByRef mfname As Object, ByRef fsize As Object, ByRef fdate As Object, ByRef fowner As Object, ByRef fsource As Object)
 		Dim tag As String
-		Dim istr, t1 As String
-		Dim mdp_file As String = ""
+		Dim istr As String
+		Dim original_name As String = ""
 		Dim FSA_history_xml As String = ""
 		Dim i, j As Integer
 		Dim root As XmlNode
@@ -104,7 +104,7 @@ Partial Public Class frmMainPage
 						tag = root.ChildNodes.Item(i).Attributes.Item(j).Name.ToString
 						istr = root.ChildNodes.Item(i).Attributes.Item(j).Value.ToString
 						If tag = "Original_Name" Then
-							mdp_file = istr
+							original_name = istr
 						End If
 						If tag = "MDP_Name" Then
 							mfname = istr
@@ -122,13 +122,12 @@ Partial Public Class frmMainPage
 							fsource = istr
 						End If
 					Next
-					t1 = System.IO.Path.GetFileName(srcfle)
 					' When the name does not match, the values just read are cleared. This keeps a
 					' later non-match from returning another entry's data.
-					If mdp_file = System.IO.Path.GetFileName(srcfle) Then
+					If original_name = System.IO.Path.GetFileName(srcfle) Then
 						Exit For
 					Else
-						mdp_file = ""
+						original_name = ""
 						mfname = ""
 						fsize = ""
 						fdate = ""
@@ -161,10 +160,10 @@ Partial Public Class frmMainPage
 		src_xml = profile_folder & "\" & src_xml & "_history.xml"
 	End Sub
 	Private Sub add_file_history(ByVal site_id, ByVal profile_folder, ByVal ofname, ByVal mfname, ByVal category, ByVal fsize, ByVal fdate, ByVal fowner)
-		Dim ofname_attr, odate_attr As XmlAttribute
+		Dim category_attr, odate_attr As XmlAttribute
 		Dim nroot As XmlNode
 		Dim nchild As XmlNode
-		Dim nomdp_attr, nofld_attr, nmfld_attr, nsize_attr, nfowner_attr As XmlAttribute
+		Dim nomdp_attr, nofld_attr, source_attr, nsize_attr, nfowner_attr As XmlAttribute
 		Dim FSA_history_xml As String = ""
 		Dim myXmlDocument As XmlDocument
 		get_history_file(site_id, profile_folder, ofname, FSA_history_xml)
@@ -179,24 +178,24 @@ Partial Public Class frmMainPage
 			nofld_attr.Value = System.IO.Path.GetFileName(ofname)
 			nomdp_attr = myXmlDocument.CreateAttribute("MDP_Name")
 			nomdp_attr.Value = System.IO.Path.GetFileName(mfname)
-			ofname_attr = myXmlDocument.CreateAttribute("Category")
+			category_attr = myXmlDocument.CreateAttribute("Category")
 			' Only the last path segment of the category is stored.
-			ofname_attr.Value = System.IO.Path.GetFileName(category)
+			category_attr.Value = System.IO.Path.GetFileName(category)
 			nsize_attr = myXmlDocument.CreateAttribute("Size")
 			nsize_attr.Value = fsize
 			odate_attr = myXmlDocument.CreateAttribute("Date")
 			odate_attr.Value = fdate
 			nfowner_attr = myXmlDocument.CreateAttribute("Owner")
 			nfowner_attr.Value = fowner
-			nmfld_attr = myXmlDocument.CreateAttribute("Source")
-			nmfld_attr.Value = System.IO.Path.GetDirectoryName(ofname)
+			source_attr = myXmlDocument.CreateAttribute("Source")
+			source_attr.Value = System.IO.Path.GetDirectoryName(ofname)
 			nchild.Attributes.Append(nofld_attr)
 			nchild.Attributes.Append(nomdp_attr)
-			nchild.Attributes.Append(ofname_attr)
+			nchild.Attributes.Append(category_attr)
 			nchild.Attributes.Append(nsize_attr)
 			nchild.Attributes.Append(odate_attr)
 			nchild.Attributes.Append(nfowner_attr)
-			nchild.Attributes.Append(nmfld_attr)
+			nchild.Attributes.Append(source_attr)
 			nroot.AppendChild(nchild)
 			myXmlDocument.Save(FSA_history_xml)
 		Catch ex As Exception
@@ -205,11 +204,11 @@ Partial Public Class frmMainPage
 	End Sub
 	Private Sub update_file_history(ByVal ofname, ByVal mfname, ByVal category, ByVal fsize, ByVal fdate)
 		Dim tag As String = ""
-		Dim o_FSA_mdate, o_FSA_mdp_directory, o_FSA_srcdir, o_FSA_size, mdp_name As String
+		Dim o_FSA_mdate, o_FSA_owner, o_FSA_srcdir, o_FSA_size, mdp_name As String
 		Dim istr As String = ""
-		Dim mdp_file As String = ""
+		Dim original_name As String = ""
 		Dim FSA_history_xml As String = ""
-		Dim counter As Integer
+		Dim read_ok As Integer
 		Dim i, j As Integer
 		Dim root As XmlNode
 		Dim list As XmlNodeList
@@ -223,7 +222,7 @@ Partial Public Class frmMainPage
 		xmlTextWriter.Formatting = System.Xml.Formatting.Indented
 		xmlTextWriter.WriteStartDocument()
 		xmlTextWriter.WriteStartElement("History")
-		counter = -1
+		read_ok = -1
 		Try
 			doc = New XmlDocument()
 			doc.Load(FSA_history_xml)
@@ -232,18 +231,18 @@ Partial Public Class frmMainPage
 				If root.NodeType = XmlNodeType.XmlDeclaration Then Continue For
 
 				For i = 0 To root.ChildNodes.Count - 1
-					mdp_file = ""
+					original_name = ""
 					mdp_name = ""
 					o_FSA_size = ""
 					o_FSA_mdate = ""
-					o_FSA_mdp_directory = ""
+					o_FSA_owner = ""
 					o_FSA_srcdir = ""
 
 					For j = 0 To root.ChildNodes.Item(i).Attributes.Count - 1
 						tag = root.ChildNodes.Item(i).Attributes.Item(j).Name.ToString
 						istr = root.ChildNodes.Item(i).Attributes.Item(j).Value.ToString
 						If tag = "Original_Name" Then
-							mdp_file = istr
+							original_name = istr
 						End If
 						If tag = "MDP_Name" Then
 							mdp_name = istr
@@ -258,7 +257,7 @@ Partial Public Class frmMainPage
 							o_FSA_mdate = istr
 						End If
 						If tag = "Owner" Then
-							o_FSA_mdp_directory = istr
+							o_FSA_owner = istr
 						End If
 						If tag = "Source" Then
 							o_FSA_srcdir = istr
@@ -268,21 +267,21 @@ Partial Public Class frmMainPage
 					xmlTextWriter.WriteStartElement("File")
 					' The match on Original_Name ignores case. Only the matching entry gets the
 					' new size and date.
-					If LCase(System.IO.Path.GetFileName(ofname)) = LCase(mdp_file) Then
-						xmlTextWriter.WriteAttributeString("Original_Name", mdp_file)
+					If LCase(System.IO.Path.GetFileName(ofname)) = LCase(original_name) Then
+						xmlTextWriter.WriteAttributeString("Original_Name", original_name)
 						xmlTextWriter.WriteAttributeString("MDP_Name", mdp_name)
 						xmlTextWriter.WriteAttributeString("Category", category)
 						xmlTextWriter.WriteAttributeString("Size", fsize)
 						xmlTextWriter.WriteAttributeString("Date", fdate)
-						xmlTextWriter.WriteAttributeString("Owner", o_FSA_mdp_directory)
+						xmlTextWriter.WriteAttributeString("Owner", o_FSA_owner)
 						xmlTextWriter.WriteAttributeString("Source", o_FSA_srcdir)
 					Else
-						xmlTextWriter.WriteAttributeString("Original_Name", mdp_file)
+						xmlTextWriter.WriteAttributeString("Original_Name", original_name)
 						xmlTextWriter.WriteAttributeString("MDP_Name", mdp_name)
 						xmlTextWriter.WriteAttributeString("Category", category)
 						xmlTextWriter.WriteAttributeString("Size", o_FSA_size)
 						xmlTextWriter.WriteAttributeString("Date", o_FSA_mdate)
-						xmlTextWriter.WriteAttributeString("Owner", o_FSA_mdp_directory)
+						xmlTextWriter.WriteAttributeString("Owner", o_FSA_owner)
 						' Other entries get the folder of ofname as Source, which is the folder
 						' this history file belongs to.
 						xmlTextWriter.WriteAttributeString("Source", System.IO.Path.GetDirectoryName(ofname))
@@ -292,12 +291,12 @@ Partial Public Class frmMainPage
 			Next
 		Catch ex As Exception
 			obreren_log(product_id + ", Update File History", "Error(15):  " + ex.ToString)
-			counter = 0
+			read_ok = 0
 		End Try
 		xmlTextWriter.WriteEndElement()
 		xmlTextWriter.WriteEndDocument()
 		xmlTextWriter.Close()
-		If counter = -1 Then
+		If read_ok = -1 Then
 			FileCopy("newhistory.xml", FSA_history_xml)
 		End If
 		Kill("newhistory.xml")
@@ -305,10 +304,10 @@ Partial Public Class frmMainPage
 	Private Sub delete_file_history(ByVal site_id, ByVal ofname, ByVal FSA_history_xml)
 		Dim o_FSA_category As String
 		Dim tag As String = ""
-		Dim o_FSA_mdate, o_FSA_mdp_directory, o_fdir, o_FSA_size As String
-		Dim counter As Integer
+		Dim o_FSA_mdate, o_FSA_owner, o_fdir, o_FSA_size As String
+		Dim read_ok As Integer
 		Dim ofile As String
-		Dim mdp_file As String = ""
+		Dim original_name As String = ""
 		Dim history_xml As String = ""
 		Dim istr As String = ""
 		Dim i, j As Integer
@@ -322,7 +321,7 @@ Partial Public Class frmMainPage
 		xmlTextWriter.Formatting = System.Xml.Formatting.Indented
 		xmlTextWriter.WriteStartDocument()
 		xmlTextWriter.WriteStartElement("History")
-		counter = -1
+		read_ok = -1
 		Try
 			doc = New XmlDocument()
 			doc.Load(history_xml)
@@ -330,17 +329,17 @@ Partial Public Class frmMainPage
 			For Each root In list
 				If root.NodeType = XmlNodeType.XmlDeclaration Then Continue For
 				For i = 0 To root.ChildNodes.Count - 1
-					mdp_file = ""
+					original_name = ""
 					ofile = ""
 					o_FSA_size = ""
 					o_FSA_mdate = ""
-					o_FSA_mdp_directory = ""
+					o_FSA_owner = ""
 					o_fdir = ""
 					For j = 0 To root.ChildNodes.Item(i).Attributes.Count - 1
 						tag = root.ChildNodes.Item(i).Attributes.Item(j).Name.ToString
 						istr = root.ChildNodes.Item(i).Attributes.Item(j).Value.ToString
 						If tag = "Original_Name" Then
-							mdp_file = istr
+							original_name = istr
 						End If
 						If tag = "MDP_Name" Then
 							ofile = istr
@@ -355,7 +354,7 @@ Partial Public Class frmMainPage
 							o_FSA_mdate = istr
 						End If
 						If tag = "Owner" Then
-							o_FSA_mdp_directory = istr
+							o_FSA_owner = istr
 						End If
 						If tag = "Source" Then
 							o_fdir = istr
@@ -365,12 +364,12 @@ Partial Public Class frmMainPage
 					' Original_Name. Every entry with that name is dropped.
 					If System.IO.Path.GetFileName(ofname) <> ofile Then
 						xmlTextWriter.WriteStartElement("File")
-						xmlTextWriter.WriteAttributeString("Original_Name", mdp_file)
+						xmlTextWriter.WriteAttributeString("Original_Name", original_name)
 						xmlTextWriter.WriteAttributeString("MDP_Name", ofile)
 						xmlTextWriter.WriteAttributeString("Category", o_FSA_category)
 						xmlTextWriter.WriteAttributeString("Size", o_FSA_size)
 						xmlTextWriter.WriteAttributeString("Date", o_FSA_mdate)
-						xmlTextWriter.WriteAttributeString("Owner", o_FSA_mdp_directory)
+						xmlTextWriter.WriteAttributeString("Owner", o_FSA_owner)
 						xmlTextWriter.WriteAttributeString("Source", o_fdir)
 						xmlTextWriter.WriteEndElement()
 					End If
@@ -378,14 +377,14 @@ Partial Public Class frmMainPage
 			Next
 		Catch ex As Exception
 			obreren_log(product_id + ", Delete File History", "Error(16):  " + ex.ToString)
-			counter = 0
+			read_ok = 0
 		End Try
 		xmlTextWriter.WriteEndElement()
 		xmlTextWriter.WriteEndDocument()
 		xmlTextWriter.Close()
 		' The temporary file is copied over the history only when the read finished without an
 		' exception. This means a failed load never replaces the history with an empty one.
-		If counter = -1 Then
+		If read_ok = -1 Then
 			FileCopy("newhistory.xml", history_xml)
 		End If
 		Kill("newhistory.xml")
@@ -397,7 +396,7 @@ Partial Public Class frmMainPage
 		Dim root As XmlNode
 		Dim list As XmlNodeList
 		Dim doc As XmlDocument
-		Dim attr, istr, category, auto_approve_enabled, email, pending_review As String
+		Dim attr, istr, category, required, email, pending_review As String
 		Dim site_id As String
 		Dim i, j As Integer
 
@@ -434,20 +433,20 @@ Partial Public Class frmMainPage
 
 						If root.ChildNodes.Item(i).Name.ToString = "Approval" Then
 							category = ""
-							auto_approve_enabled = ""
+							required = ""
 							email = ""
 							pending_review = ""
 							For j = 0 To root.ChildNodes.Item(i).Attributes.Count - 1
 								attr = root.ChildNodes.Item(i).Attributes.Item(j).Name.ToString
 								istr = root.ChildNodes.Item(i).Attributes.Item(j).Value.ToString
 								If attr = "Category" Then category = istr
-								If attr = "Required" Then auto_approve_enabled = istr
+								If attr = "Required" Then required = istr
 								If attr = "Email_Address" Then email = istr
 								If attr = "Pending_Review" Then pending_review = istr
 							Next
 							' Approval elements without a Category are ignored.
 							If category <> "" Then
-								add_category_to_list(auto_approve_enabled, category, email, pending_review)
+								add_category_to_list(required, category, email, pending_review)
 							End If
 						End If
 					End If

@@ -20,8 +20,8 @@ Partial Public Class frmMainPage
         source = Replace(LCase(source), "https:\", "https_")
         source = Replace(LCase(source), "\", "_")
 
-        Dim file1 As String = source & ".xml"
-        Dim file2 As String = "new_" & source & ".xml"
+        Dim list_file As String = source & ".xml"
+        Dim new_list_file As String = "new_" & source & ".xml"
 
         Dim attrib_value As String
         Dim x As Integer
@@ -30,7 +30,7 @@ Partial Public Class frmMainPage
 
         ' Every other entry is copied to a temporary file first. The new entry is then added to
         ' that copy, which is saved over the real list.
-        Dim writer As XmlTextWriter = New XmlTextWriter(file2, Nothing)
+        Dim writer As XmlTextWriter = New XmlTextWriter(new_list_file, Nothing)
         writer.Indentation = 2
         writer.Formatting = Formatting.Indented
         writer.WriteStartDocument()
@@ -39,7 +39,7 @@ Partial Public Class frmMainPage
         Try
             Dim doc As XmlDocument = New XmlDocument()
             doc.XmlResolver = Nothing
-            doc.Load(file1)
+            doc.Load(list_file)
 
             Dim nodeList As XmlNodeList = doc.GetElementsByTagName("File")
 
@@ -100,7 +100,7 @@ Partial Public Class frmMainPage
         ' the list could not be read, as before the first download, it holds the new entry alone.
         Dim doc2 As XmlDocument = New XmlDocument()
         doc2.XmlResolver = Nothing
-        doc2.Load(file2)
+        doc2.Load(new_list_file)
 
         Dim elem1 As XmlElement = doc2.CreateElement("File")
 
@@ -123,9 +123,9 @@ Partial Public Class frmMainPage
         elem1.SetAttributeNode(attrib5)
 
         doc2.DocumentElement.AppendChild(elem1)
-        doc2.Save(file1)
+        doc2.Save(list_file)
 
-        Kill(file2)
+        Kill(new_list_file)
 
     End Sub
 
@@ -147,25 +147,25 @@ Partial Public Class frmMainPage
         source = Replace(LCase(source), "https:\", "https_")
         source = Replace(LCase(source), "\", "_")
 
-        Dim file1 As String = source & ".xml"
-        Dim file2 As String = "new_" & source & ".xml"
+        Dim list_file As String = source & ".xml"
+        Dim new_list_file As String = "new_" & source & ".xml"
 
 
         Dim attrib_value As String
         Dim x As Integer
         Dim attrib_name As String
-        Dim update_attrib As Integer
-        Dim new_file As Integer
+        Dim entry_found As Integer
+        Dim up_to_date As Integer
 
         Try
             Dim doc As XmlDocument = New XmlDocument()
             doc.XmlResolver = Nothing
-            doc.Load(file1)
+            doc.Load(list_file)
 
             Dim nodeList As XmlNodeList = doc.GetElementsByTagName("File")
 
-            new_file = 0
-            update_attrib = 0
+            up_to_date = 0
+            entry_found = 0
 
 
             For Each node As XmlNode In nodeList
@@ -208,9 +208,9 @@ Partial Public Class frmMainPage
                             ' another format counts as changed.
                             If this_modified_by <> modified_by Or this_date_stamp <> date_stamp Or this_document_size <> document_size Then
                             Else
-                                new_file = -1
+                                up_to_date = -1
                             End If
-                            update_attrib = -1
+                            entry_found = -1
                             ' This only leaves the attribute loop. The check below then stops the
                             ' node loop at the first entry with the same document and source.
                             Exit For
@@ -219,7 +219,7 @@ Partial Public Class frmMainPage
                     End If
                 Next
 
-                If update_attrib = -1 Then
+                If entry_found = -1 Then
                     Exit For
                 End If
 
@@ -231,7 +231,7 @@ Partial Public Class frmMainPage
         End Try
 
 
-        file_check = new_file
+        file_check = up_to_date
 
     End Function
 

@@ -16,7 +16,7 @@ Partial Public Class frmMainPage
     ''' </summary>
     Private Sub save_setup()
 
-        Dim xml_s As String = ""
+        Dim message_text As String = ""
         Dim xml_product_id As String = ""
         Dim xml_t As XmlNode
         Dim xml_tl As XmlNodeList
@@ -266,7 +266,7 @@ Partial Public Class frmMainPage
 
                 ' Only webdata_rowcnt is used from this select; it decides between insert and
                 ' update below. Now is turned into text in the current culture's date format.
-                web_sqlx = "SELECT *,'" & "[" & Now & "]" & "' as ROWDATE,'[ROWEND]' as ROWEND "
+                web_sqlx = "SELECT *,'[" & Now & "]' as ROWDATE,'[ROWEND]' as ROWEND "
                 web_sqlx += "from mdp_client_folder "
                 web_sqlx += "where site_id = '[SID]' "
                 web_sqlx += "and folder_type = 'DOCUMENT' "
@@ -307,7 +307,7 @@ Partial Public Class frmMainPage
                 ' The PROFILE record stores Application.StartupPath, the folder holding
                 ' MDPSPCconfig.xml. It uses the same site, machine, user and SPC key as the
                 ' DOCUMENT record.
-                web_sqlx = "SELECT *,'" & "[" & Now & "]" & "' as ROWDATE,'[ROWEND]' as ROWEND "
+                web_sqlx = "SELECT *,'[" & Now & "]' as ROWDATE,'[ROWEND]' as ROWEND "
                 web_sqlx += "from mdp_client_folder "
                 web_sqlx += "where site_id = '[SID]' "
                 web_sqlx += "and folder_type = 'PROFILE' "
@@ -346,7 +346,6 @@ Partial Public Class frmMainPage
                 ' folder exists. Otherwise the setup stays marked as changed, and the next save
                 ' repeats the whole run, config and database writes included.
                 If Directory.Exists(i_target_folder.Text) Then
-                    Dim miss_appr As String = ""
                     Dim di As New IO.DirectoryInfo(i_target_folder.Text)
                     ' The file list is taken once. Each qualifying category row rescans it and
                     ' reloads every XML file, so the work grows as files times rows.
@@ -355,7 +354,7 @@ Partial Public Class frmMainPage
                     For y = 0 To i_category_approval_list.RowCount - 1
                         If i_category_approval_list.Rows(y).Cells(3).Value = False And i_category_approval_list.Rows(y).Cells(1).Value <> "" Then
                             'should be reviewed
-                            Dim miss_appr_taken As Integer = 0
+                            Dim approvals_cleared As Integer = 0
                             For Each dra In diar1
                                 ' Reset for each file so values read from the previous file never
                                 ' appear in this one.
@@ -516,7 +515,7 @@ Partial Public Class frmMainPage
                                                         ' category and on the row's email as it stands in
                                                         ' the grid.
                                                         If xml_status <> "READY" Then
-                                                            If miss_appr_taken = 0 Then
+                                                            If approvals_cleared = 0 Then
                                                                 ' remove emails pending approval
                                                                 web_sqlx = "delete mdp_approval "
                                                                 web_sqlx += "where site_id = '[SID]' "
@@ -527,7 +526,7 @@ Partial Public Class frmMainPage
                                                                 sanitize_data(temp_data, 1)
                                                                 web_sqlx += "and approval_email_address = '" & temp_data & "' "
                                                                 web_sqlx += "and " & random_and_for_query()
-                                                                miss_appr_taken = -1
+                                                                approvals_cleared = -1
 
                                                                 webdata_sql = web_sqlx
                                                                 webdata.ShowDialog()
@@ -535,8 +534,6 @@ Partial Public Class frmMainPage
                                                             End If
 
                                                         End If
-                                                        temp_data = i_category_approval_list.Rows(y).Cells(1).Value
-                                                        sanitize_data(temp_data, 1)
                                                     End If
                                                     ' The email from the grid replaces the one read from
                                                     ' the file.
@@ -603,14 +600,14 @@ Partial Public Class frmMainPage
         Else
             ' Reached when the setup is not marked as changed. A blank target folder is only
             ' reported, not saved.
-            xml_s = "No changes have been made to the Setup information.  No changes were saved." & vbNewLine & vbNewLine
+            message_text = "No changes have been made to the Setup information.  No changes were saved." & vbNewLine & vbNewLine
             If i_target_folder.Text = "" Then
-                xml_s += "- The target Folder cannot be blank."
+                message_text += "- The target Folder cannot be blank."
 
             End If
 
 
-            MsgBox(xml_s, 0, "No Change In Setup Information")
+            MsgBox(message_text, MsgBoxStyle.OkOnly, "No Change In Setup Information")
         End If
     End Sub
 

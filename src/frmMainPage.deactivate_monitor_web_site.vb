@@ -3,10 +3,6 @@ Imports System.Xml
 Partial Public Class frmMainPage
     Inherits System.Windows.Forms.Form
 
-    ' GLOBAL VARIABLES
-
-    ' Define this tab page as a variable
-
     Private Sub deactivate_license()
 
         ' Set deactivate button on setup tab to "updated" 
@@ -31,7 +27,7 @@ Partial Public Class frmMainPage
         If msg_response = vbYes Then
 
             q = "SELECT account_id,"
-            q = q & "'[" & CStr(Now()) & "]' as ROWDATE,"
+            q = q & "'[" & Now() & "]' as ROWDATE,"
             q = q & "'[ROWEND]' as ROWEND "
             q = q & "from mdp_site "
             q = q & "where site_id = '[SID]' "
@@ -48,9 +44,9 @@ Partial Public Class frmMainPage
                 ' Delete License Entry (Waiting Server Response)
                 q = "delete mdp_license "
                 q = q & "where account_id = '" & Replace(account_id, "'", "''") & "' "
-                q = q & "and computer_id = '" & Replace(CStr(Environment.MachineName.ToString()), "'", "''") & "' "
+                q = q & "and computer_id = '" & Replace(Environment.MachineName, "'", "''") & "' "
                 q = q & "and product_id = 'SPC' "
-                q = q & "and license_id = '" & Replace(CStr(Environment.UserName.ToString()), "'", "''") & "' "
+                q = q & "and license_id = '" & Replace(Environment.UserName, "'", "''") & "' "
                 q = q & "and " & random_and_for_query()
                 webdata_sql = q
                 webdata.ShowDialog()
@@ -58,9 +54,9 @@ Partial Public Class frmMainPage
                 ' Delete Client Folder Entry (Waiting Server Response)
                 q = "delete mdp_client_folder "
                 q = q & "where site_id = '[SID]' "
-                q = q & "and computer_id = '" & Replace(CStr(Environment.MachineName.ToString()), "'", "''") & "' "
+                q = q & "and computer_id = '" & Replace(Environment.MachineName, "'", "''") & "' "
                 q = q & "and client_application = 'SPC' "
-                q = q & "and security_id = '" & Replace(CStr(Environment.UserName.ToString()), "'", "''") & "' "
+                q = q & "and security_id = '" & Replace(Environment.UserName, "'", "''") & "' "
                 q = q & "and " & random_and_for_query()
                 webdata_sql = q
                 webdata.ShowDialog()
@@ -132,7 +128,7 @@ Partial Public Class frmMainPage
 
         ' Update the Process Documents Tab
         o_statusbar.Items.Clear()
-        o_statusbar.Items.Add("Last Document Queue Update:  " & CStr(Now()))
+        o_statusbar.Items.Add("Last Document Queue Update:  " & Now())
 
         ' Enable background processing timer
         t_folder_monitor.Enabled = True
@@ -228,13 +224,13 @@ Partial Public Class frmMainPage
         Dim i As Integer
         Dim j As Integer
         Dim k As Integer
-        Dim [type] As String
-        Dim value As String
+        Dim attribute_name As String
+        Dim attribute_value As String
         Dim d_target_folder As String
         Dim d_source_folder As String
         Dim d_file_name As String
-        Dim d_site As String
-        Dim d_list_name As String
+        Dim d_original_name As String
+        Dim d_category As String
         Dim q As String
         Dim file_to_process As String
         Dim temp_view_list_guid As String
@@ -244,19 +240,19 @@ Partial Public Class frmMainPage
         Dim my_user_id As String
         Dim my_user_password As String
         Dim my_folder As String
-        Dim c_site As String
+        Dim failed_site As String
         Dim sitename As String
         Dim sourcename As String
         Dim listname As String
         Dim categoryname As String
-        Dim TargetFileString_ As String
+        Dim profile_file As String
 
         ' Database queries
         Dim q_1 As String
 
         ' Initialize variables
-        [type] = ""
-        value = ""
+        attribute_name = ""
+        attribute_value = ""
         sitename = ""
         d_target_folder = ""
         sourcename = ""
@@ -265,7 +261,7 @@ Partial Public Class frmMainPage
         temp_view_name = ""
         temp_view_list_guid = ""
         temp_remove_source_document = ""
-        c_site = ""
+        failed_site = ""
 
 
         ' Read the Site ID from the setup tab
@@ -273,12 +269,12 @@ Partial Public Class frmMainPage
 
         ' Obtain the active folders for this user
         q_1 = "SELECT *,"
-        q_1 = q_1 & "'[" & CStr(Now()) & "]' as ROWDATE,"
+        q_1 = q_1 & "'[" & Now() & "]' as ROWDATE,"
         q_1 = q_1 & "'[ROWEND]' as ROWEND "
         q_1 = q_1 & "from mdp_client_folder "
         q_1 = q_1 & "where site_id = '[SID]' "
-        q_1 = q_1 & "and computer_id = '" & Replace(CStr(Environment.MachineName.ToString()), "'", "''") & "' "
-        q_1 = q_1 & "and security_id = '" & Replace(CStr(Environment.UserName.ToString()), "'", "''") & "' "
+        q_1 = q_1 & "and computer_id = '" & Replace(Environment.MachineName, "'", "''") & "' "
+        q_1 = q_1 & "and security_id = '" & Replace(Environment.UserName, "'", "''") & "' "
         q_1 = q_1 & "and folder_type = 'PROFILE' "
         q_1 = q_1 & "and client_application = 'SPCA' "
         q_1 = q_1 & "and " & random_and_for_query()
@@ -291,88 +287,88 @@ Partial Public Class frmMainPage
 
             my_folder = webdata_fields(1, get_column_id("folder"))
 
-            TargetFileString_ = my_folder & "\mdpspca_" & site_id & "_" & Environment.UserName.ToString() & ".xml"
+            profile_file = my_folder & "\mdpspca_" & site_id & "_" & Environment.UserName.ToString() & ".xml"
 
             ' Open the Collector File
-            Dim ProjectsXmlDocument As New System.Xml.XmlDocument
-            Dim ProjectNodeList As XmlNodeList  ' Project Collection
-            Dim FileInfos As System.IO.FileInfo()
+            Dim profile_doc As New System.Xml.XmlDocument
+            Dim profile_list As XmlNodeList
+            Dim folder_files As System.IO.FileInfo()
 
             Try
 
                 ' Load and retrieve element names to process
-                ProjectsXmlDocument.XmlResolver = Nothing
-                ProjectsXmlDocument.Load(TargetFileString_)
-                ProjectNodeList = ProjectsXmlDocument.GetElementsByTagName("Profile")
+                profile_doc.XmlResolver = Nothing
+                profile_doc.Load(profile_file)
+                profile_list = profile_doc.GetElementsByTagName("Profile")
 
-                Dim ProjectNode As XmlNode
+                Dim profile_node As XmlNode
 
-                For Each ProjectNode In ProjectNodeList
+                For Each profile_node In profile_list
 
                     column_count = -1
 
-                    For j = 0 To ProjectNode.ChildNodes.Count - 1
+                    For j = 0 To profile_node.ChildNodes.Count - 1
 
                         ' Get Site Value
-                        If ProjectNode.ChildNodes.Item(j).Name.ToString() = "Site" Then
-                            sitename = ProjectNode.ChildNodes.Item(j).InnerText
+                        If profile_node.ChildNodes.Item(j).Name.ToString() = "Site" Then
+                            sitename = profile_node.ChildNodes.Item(j).InnerText
                         End If
 
                         ' Get List Value
-                        If ProjectNode.ChildNodes.Item(j).Name.ToString() = "List" Then
-                            listname = ProjectNode.ChildNodes.Item(j).InnerText
+                        If profile_node.ChildNodes.Item(j).Name.ToString() = "List" Then
+                            listname = profile_node.ChildNodes.Item(j).InnerText
                         End If
 
                         ' Get Category Value
-                        If ProjectNode.ChildNodes.Item(j).Name.ToString() = "Category" Then
-                            categoryname = ProjectNode.ChildNodes.Item(j).InnerText
+                        If profile_node.ChildNodes.Item(j).Name.ToString() = "Category" Then
+                            categoryname = profile_node.ChildNodes.Item(j).InnerText
                         End If
 
                         ' Get Source Folder Value
-                        If ProjectNode.ChildNodes.Item(j).Name.ToString() = "Source" Then
-                            sourcename = ProjectNode.ChildNodes.Item(j).InnerText
+                        If profile_node.ChildNodes.Item(j).Name.ToString() = "Source" Then
+                            sourcename = profile_node.ChildNodes.Item(j).InnerText
                         End If
 
                         ' Get View Name Value
-                        If ProjectNode.ChildNodes.Item(j).Name.ToString() = "View_Name" Then
-                            temp_view_name = ProjectNode.ChildNodes.Item(j).InnerText
+                        If profile_node.ChildNodes.Item(j).Name.ToString() = "View_Name" Then
+                            temp_view_name = profile_node.ChildNodes.Item(j).InnerText
                         End If
 
                         ' Get View_GUID Value
-                        If ProjectNode.ChildNodes.Item(j).Name.ToString() = "View_GUID" Then
-                            temp_view_list_guid = ProjectNode.ChildNodes.Item(j).InnerText
+                        If profile_node.ChildNodes.Item(j).Name.ToString() = "View_GUID" Then
+                            temp_view_list_guid = profile_node.ChildNodes.Item(j).InnerText
                         End If
 
                         ' Remove original document
-                        If ProjectNode.ChildNodes.Item(j).Name.ToString() = "Document_Removal" Then
-                            temp_remove_source_document = ProjectNode.ChildNodes.Item(j).InnerText
+                        If profile_node.ChildNodes.Item(j).Name.ToString() = "Document_Removal" Then
+                            temp_remove_source_document = profile_node.ChildNodes.Item(j).InnerText
                         End If
 
-                        Select Case ProjectNode.ChildNodes.Item(j).Name.ToString()
+                        Select Case profile_node.ChildNodes.Item(j).Name.ToString()
                             Case "Credentials"  ' Get attributes
                                 ' Get attributes
-                                For i = 0 To ProjectNode.ChildNodes.Item(j).Attributes.Count - 1
-                                    [type] = ProjectNode.ChildNodes.Item(j).Attributes.Item(i).Name.ToString()
-                                    value = ProjectNode.ChildNodes.Item(j).Attributes.Item(i).Value.ToString()
+                                For i = 0 To profile_node.ChildNodes.Item(j).Attributes.Count - 1
+                                    attribute_name = profile_node.ChildNodes.Item(j).Attributes.Item(i).Name.ToString()
+                                    attribute_value = profile_node.ChildNodes.Item(j).Attributes.Item(i).Value.ToString()
 
                                     ' Get Credential Type
-                                    If [type] = "Type" Then
-                                        credential_type = value
+                                    If attribute_name = "Type" Then
+                                        credential_type = attribute_value
                                     End If
 
                                     ' Get Domain Value
-                                    If [type] = "Domain" Then
-                                        my_domain = value
+                                    If attribute_name = "Domain" Then
+                                        my_domain = attribute_value
                                     End If
 
                                     ' Get User_ID Value
-                                    If [type] = "User_ID" Then
-                                        my_user_id = RijndaelSimple.Decrypt(value, RijndaelSimple.passPhrase, RijndaelSimple.saltValue, RijndaelSimple.hashAlgorithm, RijndaelSimple.passwordIterations, RijndaelSimple.initVector, RijndaelSimple.keySize)
+                                    If attribute_name = "User_ID" Then
+                                        my_user_id = RijndaelSimple.Decrypt(attribute_value, RijndaelSimple.passPhrase, RijndaelSimple.saltValue, RijndaelSimple.hashAlgorithm, RijndaelSimple.passwordIterations, RijndaelSimple.initVector, RijndaelSimple.keySize)
                                     End If
 
                                     ' Get User_Password Value
-                                    If [type] = "User_Password" Then
-                                        my_user_password = RijndaelSimple.Decrypt(value, RijndaelSimple.passPhrase, RijndaelSimple.saltValue, RijndaelSimple.hashAlgorithm, RijndaelSimple.passwordIterations, RijndaelSimple.initVector, RijndaelSimple.keySize)
+                                    If attribute_name = "User_Password" Then
+                                        my_user_password = RijndaelSimple.Decrypt(attribute_value, RijndaelSimple.passPhrase, RijndaelSimple.saltValue, RijndaelSimple.hashAlgorithm, RijndaelSimple.passwordIterations, RijndaelSimple.initVector, RijndaelSimple.keySize)
                                     End If
                                 Next
                         End Select
@@ -381,13 +377,13 @@ Partial Public Class frmMainPage
 
                     ' ********** PROCESS FILES IN THE ROOT DIRECTORY **********
                     ' Get the list of files in the root folder
-                    Dim DirectoryInfo_ As New System.IO.DirectoryInfo(my_folder)
-                    FileInfos = DirectoryInfo_.GetFiles()
+                    Dim profile_directory As New System.IO.DirectoryInfo(my_folder)
+                    folder_files = profile_directory.GetFiles()
 
-                    Dim FileInfo_ As System.IO.FileInfo
+                    Dim folder_file As System.IO.FileInfo
 
                     ' Check the history files of this profile in the folder
-                    For Each FileInfo_ In FileInfos
+                    For Each folder_file In folder_files
 
                         If temp_remove_source_document = "Y" Then
 
@@ -397,50 +393,50 @@ Partial Public Class frmMainPage
                             d_target_folder = d_target_folder.Replace("http://", "")
 
                             ' Search for match
-                            If InStr(LCase(FileInfo_.ToString()), LCase("mdpspc_" & i_site_id.Text & "_" & d_target_folder & "_" & listname)) > 0 Then
-                                If InStr(LCase(FileInfo_.ToString()), "_history.xml") > 0 Then  ' source file found, check for removal
-                                    file_to_process = my_folder & "\" & FileInfo_.Name
+                            If InStr(LCase(folder_file.ToString()), LCase("mdpspc_" & i_site_id.Text & "_" & d_target_folder & "_" & listname)) > 0 Then
+                                If InStr(LCase(folder_file.ToString()), "_history.xml") > 0 Then  ' source file found, check for removal
+                                    file_to_process = my_folder & "\" & folder_file.Name
                                     If Dir(file_to_process, FileAttribute.Normal) <> "" Then
 
                                         ' Open the Collector History File
-                                        Dim ProjectsXmlDocument2 As System.Xml.XmlDocument
-                                        Dim ProjectNodeList2 As XmlNodeList  ' Project Collection
+                                        Dim history_doc As System.Xml.XmlDocument
+                                        Dim history_list As XmlNodeList
 
                                         Try
-                                            ProjectsXmlDocument2 = New System.Xml.XmlDocument
-                                            ProjectsXmlDocument2.XmlResolver = Nothing
-                                            ProjectsXmlDocument2.Load(file_to_process)
-                                            ProjectNodeList2 = ProjectsXmlDocument2.GetElementsByTagName("History")
-                                            Dim ProjectNode2 As XmlNode
-                                            For Each ProjectNode2 In ProjectNodeList2
-                                                For j = 0 To ProjectNode2.ChildNodes.Count - 1
-                                                    For k = 0 To ProjectNode2.ChildNodes.Item(j).Attributes.Count - 1
-                                                        [type] = ProjectNode2.ChildNodes.Item(j).Attributes.Item(k).Name.ToString()
-                                                        value = ProjectNode2.ChildNodes.Item(j).Attributes.Item(k).Value.ToString()
+                                            history_doc = New System.Xml.XmlDocument
+                                            history_doc.XmlResolver = Nothing
+                                            history_doc.Load(file_to_process)
+                                            history_list = history_doc.GetElementsByTagName("History")
+                                            Dim history_node As XmlNode
+                                            For Each history_node In history_list
+                                                For j = 0 To history_node.ChildNodes.Count - 1
+                                                    For k = 0 To history_node.ChildNodes.Item(j).Attributes.Count - 1
+                                                        attribute_name = history_node.ChildNodes.Item(j).Attributes.Item(k).Name.ToString()
+                                                        attribute_value = history_node.ChildNodes.Item(j).Attributes.Item(k).Value.ToString()
 
                                                         ' Get the Original Document Value
-                                                        If [type] = "Original_Name" Then
-                                                            d_site = value
+                                                        If attribute_name = "Original_Name" Then
+                                                            d_original_name = attribute_value
                                                         End If
 
                                                         ' Get Document Value
-                                                        If [type] = "MDP_Name" Then
-                                                            d_file_name = value
+                                                        If attribute_name = "MDP_Name" Then
+                                                            d_file_name = attribute_value
                                                         End If
 
                                                         ' Get Source Folder Value
-                                                        If [type] = "Source" Then
-                                                            d_source_folder = value
+                                                        If attribute_name = "Source" Then
+                                                            d_source_folder = attribute_value
                                                         End If
 
                                                         ' Get Category Value
-                                                        If [type] = "Category" Then
-                                                            d_list_name = value
+                                                        If attribute_name = "Category" Then
+                                                            d_category = attribute_value
                                                         End If
                                                     Next  ' Attributes
 
                                                     ' Compare category (user assigned value)
-                                                    If categoryname = d_list_name Then
+                                                    If categoryname = d_category Then
 
                                                         ' Initialize Variables
                                                         Dim web As WSLists.Lists
@@ -472,7 +468,7 @@ Partial Public Class frmMainPage
                                                                 ' file name only
                                                                 q = "<Where>"
                                                                 q = q & "  <Eq>"
-                                                                q = q & "    <FieldRef Name='FileLeafRef'/><Value Type='Text'>" & System.Security.SecurityElement.Escape(d_site) & "</Value>"
+                                                                q = q & "    <FieldRef Name='FileLeafRef'/><Value Type='Text'>" & System.Security.SecurityElement.Escape(d_original_name) & "</Value>"
                                                                 q = q & "  </Eq>"
                                                                 q = q & "</Where>"
 
@@ -484,7 +480,7 @@ Partial Public Class frmMainPage
 
                                                                 ' Do a query with your new WHERE CLAUSE on a Sharepoint List and set all the node properties as needed (listname, viewname, etc)
                                                                 ' result = a System.Xml.XmlNode instance
-                                                                If c_site <> sitename Then
+                                                                If failed_site <> sitename Then
                                                                     Dim result As System.Xml.XmlNode = web.GetListItems(listname, temp_view_list_guid, node, Nothing, 1, node2, String.Empty)
 
                                                                     ' Create a Reader instance to be able to read the nodes and its values in an easy Dataset way
@@ -502,21 +498,20 @@ Partial Public Class frmMainPage
 
                                                                         ' Document not found in the remote server
                                                                         ' Set the document as removed and archived
-                                                                        delete_file_and_history(d_file_name, i_target_folder.Text, "I", categoryname, d_site)
+                                                                        delete_file_and_history(d_file_name, i_target_folder.Text, "I", categoryname, d_original_name)
 
                                                                         ' Write to log file
                                                                         obreren_log("Document Processing", "Delete Request, SharePoint document is no longer available:  " & d_file_name)
 
                                                                         ' Update the history file
-                                                                        TargetFileString_ = d_source_folder.Replace("\", "/")
-                                                                        delete_file_history(site_id, TargetFileString_ & "/" & d_file_name, file_to_process)
+                                                                        delete_file_history(site_id, d_source_folder.Replace("\", "/") & "/" & d_file_name, file_to_process)
 
                                                                     End If
                                                                 End If
 
                                                             Catch ex1 As Exception
                                                                 obreren_log(product_id & ", " & "Check For Deleted Documents", "Error(27):  " & ex1.ToString())
-                                                                c_site = sitename
+                                                                failed_site = sitename
                                                             End Try
 
                                                         Catch ex2 As Exception

@@ -20,8 +20,8 @@ Partial Public Class frmMainPage
         obreren_log("SPC, " & " APPLICATION BEGIN", "====================================================================================================")
         obreren_log("SPC, " & " APPLICATION VERSION", Application.ProductVersion)
 
-        Me.Left = ((SystemInformation.PrimaryMonitorSize.Width.ToString()) / 2) - (Me.Width / 2)
-        Me.Top = ((SystemInformation.PrimaryMonitorSize.Height.ToString()) / 2) - (Me.Height / 2)
+        Me.Left = (SystemInformation.PrimaryMonitorSize.Width / 2) - (Me.Width / 2)
+        Me.Top = (SystemInformation.PrimaryMonitorSize.Height / 2) - (Me.Height / 2)
         Me.Text = My.Application.Info.Title
 
         'Re-Create Configuration File if it does not exist
@@ -176,10 +176,10 @@ Partial Public Class frmMainPage
             Case "&Help Contents"
 
                 Try
-                    Dim AdobeReaderSample As New Process
-                    AdobeReaderSample.StartInfo.FileName = "SPCHelp.pdf"
-                    AdobeReaderSample.StartInfo.WindowStyle = ProcessWindowStyle.Normal
-                    AdobeReaderSample.Start()
+                    Dim help_viewer As New Process
+                    help_viewer.StartInfo.FileName = "SPCHelp.pdf"
+                    help_viewer.StartInfo.WindowStyle = ProcessWindowStyle.Normal
+                    help_viewer.Start()
                 Catch ex As Exception
                     Call obreren_log(product_id & ", Menu Help", "Error(2):  " & ex.ToString)
                     MsgBox("There is a problem loading the PDF help file.  This may be due to the fact that Adobe Acrobat Reader is not installed.  Please select the HTML version.", MsgBoxStyle.OkOnly, "PDF Error")
@@ -195,7 +195,7 @@ Partial Public Class frmMainPage
 
         Dim a_site_id As String = ""
         Dim a_category As String = ""
-        Dim a_payload As String = ""
+        Dim a_source As String = ""
         Dim a_status As String = ""
 
         Dim xml_document As XmlDocument
@@ -203,12 +203,11 @@ Partial Public Class frmMainPage
         Dim doc_nodelist As XmlNodeList
 
         If Directory.Exists(i_target_folder.Text) Then
-            Dim local_directory As String = ""
-            Dim id As DirectoryInfo = New DirectoryInfo(i_target_folder.Text)
-            For Each f As FileInfo In id.GetFiles
+            Dim target_directory As DirectoryInfo = New DirectoryInfo(i_target_folder.Text)
+            For Each f As FileInfo In target_directory.GetFiles
                 a_site_id = String.Empty
                 a_category = String.Empty
-                a_payload = String.Empty
+                a_source = String.Empty
                 a_status = String.Empty
 
                 If LCase(Path.GetExtension(f.FullName)) = ".xml" And InStr(f.FullName, "@" & i_site_id.Text & "-") Then
@@ -219,7 +218,7 @@ Partial Public Class frmMainPage
                         For Each doc_node In doc_nodelist
                             For c = 0 To doc_node.ChildNodes.Count - 1
                                 If doc_node.ChildNodes.Item(c).Name.ToString = "Site_ID" Then a_site_id = doc_node.ChildNodes.Item(c).InnerText
-                                If doc_node.ChildNodes.Item(c).Name.ToString = "Source" Then a_payload = doc_node.ChildNodes.Item(c).InnerText
+                                If doc_node.ChildNodes.Item(c).Name.ToString = "Source" Then a_source = doc_node.ChildNodes.Item(c).InnerText
                                 If doc_node.ChildNodes.Item(c).Name.ToString = "Status" Then a_status = doc_node.ChildNodes.Item(c).InnerText
                                 If doc_node.ChildNodes.Item(c).Name.ToString = "Category" Then a_category = doc_node.ChildNodes.Item(c).InnerText
                             Next
@@ -241,7 +240,7 @@ Partial Public Class frmMainPage
                     End Try
 
                     If no_match = 0 Then
-                        delete_file_history(site_id, a_payload & "\" & Path.GetFileNameWithoutExtension(f.FullName), profile_folder)
+                        delete_file_history(site_id, a_source & "\" & Path.GetFileNameWithoutExtension(f.FullName), profile_folder)
                         If Dir(i_target_folder.Text & "\" & Path.GetFileNameWithoutExtension(f.FullName)) <> "" Then
                             Kill(i_target_folder.Text & "\" & Path.GetFileNameWithoutExtension(f.FullName))
                         End If

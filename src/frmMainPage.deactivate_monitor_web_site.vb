@@ -287,7 +287,7 @@ Partial Public Class frmMainPage
 
             my_folder = webdata_fields(1, get_column_id("folder"))
 
-            profile_file = my_folder & "\mdpspca_" & site_id & "_" & Environment.UserName.ToString() & ".xml"
+            profile_file = my_folder & "\mdpspca_" & site_id & "_" & Environment.UserName & ".xml"
 
             ' Open the Collector File
             Dim profile_doc As New System.Xml.XmlDocument
@@ -310,46 +310,46 @@ Partial Public Class frmMainPage
                     For j = 0 To profile_node.ChildNodes.Count - 1
 
                         ' Get Site Value
-                        If profile_node.ChildNodes.Item(j).Name.ToString() = "Site" Then
+                        If profile_node.ChildNodes.Item(j).Name = "Site" Then
                             sitename = profile_node.ChildNodes.Item(j).InnerText
                         End If
 
                         ' Get List Value
-                        If profile_node.ChildNodes.Item(j).Name.ToString() = "List" Then
+                        If profile_node.ChildNodes.Item(j).Name = "List" Then
                             listname = profile_node.ChildNodes.Item(j).InnerText
                         End If
 
                         ' Get Category Value
-                        If profile_node.ChildNodes.Item(j).Name.ToString() = "Category" Then
+                        If profile_node.ChildNodes.Item(j).Name = "Category" Then
                             categoryname = profile_node.ChildNodes.Item(j).InnerText
                         End If
 
                         ' Get Source Folder Value
-                        If profile_node.ChildNodes.Item(j).Name.ToString() = "Source" Then
+                        If profile_node.ChildNodes.Item(j).Name = "Source" Then
                             sourcename = profile_node.ChildNodes.Item(j).InnerText
                         End If
 
                         ' Get View Name Value
-                        If profile_node.ChildNodes.Item(j).Name.ToString() = "View_Name" Then
+                        If profile_node.ChildNodes.Item(j).Name = "View_Name" Then
                             temp_view_name = profile_node.ChildNodes.Item(j).InnerText
                         End If
 
                         ' Get View_GUID Value
-                        If profile_node.ChildNodes.Item(j).Name.ToString() = "View_GUID" Then
+                        If profile_node.ChildNodes.Item(j).Name = "View_GUID" Then
                             temp_view_list_guid = profile_node.ChildNodes.Item(j).InnerText
                         End If
 
                         ' Remove original document
-                        If profile_node.ChildNodes.Item(j).Name.ToString() = "Document_Removal" Then
+                        If profile_node.ChildNodes.Item(j).Name = "Document_Removal" Then
                             temp_remove_source_document = profile_node.ChildNodes.Item(j).InnerText
                         End If
 
-                        Select Case profile_node.ChildNodes.Item(j).Name.ToString()
+                        Select Case profile_node.ChildNodes.Item(j).Name
                             Case "Credentials"  ' Get attributes
                                 ' Get attributes
                                 For i = 0 To profile_node.ChildNodes.Item(j).Attributes.Count - 1
-                                    attribute_name = profile_node.ChildNodes.Item(j).Attributes.Item(i).Name.ToString()
-                                    attribute_value = profile_node.ChildNodes.Item(j).Attributes.Item(i).Value.ToString()
+                                    attribute_name = profile_node.ChildNodes.Item(j).Attributes.Item(i).Name
+                                    attribute_value = profile_node.ChildNodes.Item(j).Attributes.Item(i).Value
 
                                     ' Get Credential Type
                                     If attribute_name = "Type" Then
@@ -411,8 +411,8 @@ Partial Public Class frmMainPage
                                             For Each history_node In history_list
                                                 For j = 0 To history_node.ChildNodes.Count - 1
                                                     For k = 0 To history_node.ChildNodes.Item(j).Attributes.Count - 1
-                                                        attribute_name = history_node.ChildNodes.Item(j).Attributes.Item(k).Name.ToString()
-                                                        attribute_value = history_node.ChildNodes.Item(j).Attributes.Item(k).Value.ToString()
+                                                        attribute_name = history_node.ChildNodes.Item(j).Attributes.Item(k).Name
+                                                        attribute_value = history_node.ChildNodes.Item(j).Attributes.Item(k).Value
 
                                                         ' Get the Original Document Value
                                                         If attribute_name = "Original_Name" Then

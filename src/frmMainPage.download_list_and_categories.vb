@@ -51,8 +51,8 @@ Partial Public Class frmMainPage
                 Dim this_document_size As String = ""
 
                 For x = 0 To node.Attributes.Count - 1
-                    attrib_name = node.Attributes.Item(x).Name.ToString
-                    attrib_value = node.Attributes.Item(x).Value.ToString
+                    attrib_name = node.Attributes.Item(x).Name
+                    attrib_value = node.Attributes.Item(x).Value
 
                     If LCase(attrib_name) = "document" Then
                         this_document = attrib_value
@@ -178,8 +178,8 @@ Partial Public Class frmMainPage
 
 
                 For x = 0 To node.Attributes.Count - 1
-                    attrib_name = node.Attributes.Item(x).Name.ToString
-                    attrib_value = node.Attributes.Item(x).Value.ToString
+                    attrib_name = node.Attributes.Item(x).Name
+                    attrib_value = node.Attributes.Item(x).Value
 
                     If LCase(attrib_name) = "document" Then
                         this_document = attrib_value

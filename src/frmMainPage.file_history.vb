@@ -101,8 +101,8 @@ Partial Public Class frmMainPage
 			For Each root In list
 				For i = 0 To root.ChildNodes.Count - 1
 					For j = 0 To root.ChildNodes.Item(i).Attributes.Count - 1
-						tag = root.ChildNodes.Item(i).Attributes.Item(j).Name.ToString
-						istr = root.ChildNodes.Item(i).Attributes.Item(j).Value.ToString
+						tag = root.ChildNodes.Item(i).Attributes.Item(j).Name
+						istr = root.ChildNodes.Item(i).Attributes.Item(j).Value
 						If tag = "Original_Name" Then
 							original_name = istr
 						End If
@@ -239,8 +239,8 @@ Partial Public Class frmMainPage
 					o_FSA_srcdir = ""
 
 					For j = 0 To root.ChildNodes.Item(i).Attributes.Count - 1
-						tag = root.ChildNodes.Item(i).Attributes.Item(j).Name.ToString
-						istr = root.ChildNodes.Item(i).Attributes.Item(j).Value.ToString
+						tag = root.ChildNodes.Item(i).Attributes.Item(j).Name
+						istr = root.ChildNodes.Item(i).Attributes.Item(j).Value
 						If tag = "Original_Name" Then
 							original_name = istr
 						End If
@@ -336,8 +336,8 @@ Partial Public Class frmMainPage
 					o_FSA_owner = ""
 					o_fdir = ""
 					For j = 0 To root.ChildNodes.Item(i).Attributes.Count - 1
-						tag = root.ChildNodes.Item(i).Attributes.Item(j).Name.ToString
-						istr = root.ChildNodes.Item(i).Attributes.Item(j).Value.ToString
+						tag = root.ChildNodes.Item(i).Attributes.Item(j).Name
+						istr = root.ChildNodes.Item(i).Attributes.Item(j).Value
 						If tag = "Original_Name" Then
 							original_name = istr
 						End If
@@ -411,10 +411,10 @@ Partial Public Class frmMainPage
 				For i = 0 To root.ChildNodes.Count - 1
 					' A Site_ID child selects the account for the siblings that follow it. So
 					' Site_ID has to come before Target_Folder and Approval inside an Account.
-					If root.ChildNodes.Item(i).Name.ToString = "Site_ID" Then site_id = root.ChildNodes.Item(i).InnerText
+					If root.ChildNodes.Item(i).Name = "Site_ID" Then site_id = root.ChildNodes.Item(i).InnerText
 					If site_id = i_site_id.Text Then
 
-						If root.ChildNodes.Item(i).Name.ToString = "Target_Folder" Then
+						If root.ChildNodes.Item(i).Name = "Target_Folder" Then
 							If System.IO.Directory.Exists(root.ChildNodes.Item(i).InnerText) Then
 								target_folder = root.ChildNodes.Item(i).InnerText
 							Else
@@ -431,14 +431,14 @@ Partial Public Class frmMainPage
 							End If
 						End If
 
-						If root.ChildNodes.Item(i).Name.ToString = "Approval" Then
+						If root.ChildNodes.Item(i).Name = "Approval" Then
 							category = ""
 							required = ""
 							email = ""
 							pending_review = ""
 							For j = 0 To root.ChildNodes.Item(i).Attributes.Count - 1
-								attr = root.ChildNodes.Item(i).Attributes.Item(j).Name.ToString
-								istr = root.ChildNodes.Item(i).Attributes.Item(j).Value.ToString
+								attr = root.ChildNodes.Item(i).Attributes.Item(j).Name
+								istr = root.ChildNodes.Item(i).Attributes.Item(j).Value
 								If attr = "Category" Then category = istr
 								If attr = "Required" Then required = istr
 								If attr = "Email_Address" Then email = istr

@@ -217,10 +217,10 @@ Partial Public Class frmMainPage
                         doc_nodelist = xml_document.GetElementsByTagName("Document")
                         For Each doc_node In doc_nodelist
                             For c = 0 To doc_node.ChildNodes.Count - 1
-                                If doc_node.ChildNodes.Item(c).Name.ToString = "Site_ID" Then a_site_id = doc_node.ChildNodes.Item(c).InnerText
-                                If doc_node.ChildNodes.Item(c).Name.ToString = "Source" Then a_source = doc_node.ChildNodes.Item(c).InnerText
-                                If doc_node.ChildNodes.Item(c).Name.ToString = "Status" Then a_status = doc_node.ChildNodes.Item(c).InnerText
-                                If doc_node.ChildNodes.Item(c).Name.ToString = "Category" Then a_category = doc_node.ChildNodes.Item(c).InnerText
+                                If doc_node.ChildNodes.Item(c).Name = "Site_ID" Then a_site_id = doc_node.ChildNodes.Item(c).InnerText
+                                If doc_node.ChildNodes.Item(c).Name = "Source" Then a_source = doc_node.ChildNodes.Item(c).InnerText
+                                If doc_node.ChildNodes.Item(c).Name = "Status" Then a_status = doc_node.ChildNodes.Item(c).InnerText
+                                If doc_node.ChildNodes.Item(c).Name = "Category" Then a_category = doc_node.ChildNodes.Item(c).InnerText
                             Next
                         Next
 

@@ -58,8 +58,8 @@ Partial Public Class frmMainPage
         sql = sql & "and folder_type = 'DOCUMENT' "
         ' Single quotes in the machine and user names are doubled so a name containing a quote
         ' stays inside the SQL string literal. The same is done in the second query.
-        sql = sql & "and computer_id = '" & Replace(System.Environment.MachineName.ToString, "'", "''") & "' "
-        sql = sql & "and security_id = '" & Replace(System.Environment.UserName.ToString, "'", "''") & "' "
+        sql = sql & "and computer_id = '" & Replace(System.Environment.MachineName, "'", "''") & "' "
+        sql = sql & "and security_id = '" & Replace(System.Environment.UserName, "'", "''") & "' "
         sql = sql & "and client_application = 'SPC' "
         sql = sql & "and " & random_and_for_query()
         ' The dialog runs webdata_sql. The rows it returns are read from webdata_rowcnt and
@@ -79,8 +79,8 @@ Partial Public Class frmMainPage
         sql = "SELECT DISTINCT site_id, computer_id, security_id, folder, client_application, folder_type,'[" & Now() & "]' as ROWDATE,'[ROWEND]' as ROWEND "
         sql = sql & "from mdp_client_folder "
         sql = sql & "where site_id = '[SID]'"
-        sql = sql & "and computer_id = '" & Replace(System.Environment.MachineName.ToString, "'", "''") & "' "
-        sql = sql & "and security_id = '" & Replace(System.Environment.UserName.ToString, "'", "''") & "' "
+        sql = sql & "and computer_id = '" & Replace(System.Environment.MachineName, "'", "''") & "' "
+        sql = sql & "and security_id = '" & Replace(System.Environment.UserName, "'", "''") & "' "
         sql = sql & "and client_application = 'SPCA' "
         sql = sql & "and folder_type = 'PROFILE' "
         sql = sql & "and " & random_and_for_query()
@@ -126,10 +126,10 @@ Partial Public Class frmMainPage
                         For Each target_file As String In Directory.GetFiles(profile_folder)
 
                             'Find the control file from the correct site id.
-                            work_value = LCase("mdpspca_" & site_id & "_" & System.Environment.UserName.ToString & ".xml")
+                            work_value = LCase("mdpspca_" & site_id & "_" & System.Environment.UserName & ".xml")
                             ' Both the file name and work_value are lowercased, so the case of the
                             ' site id and the user name does not matter.
-                            If InStr(LCase(Path.GetFileName(target_file.ToString)), work_value) > 0 Then
+                            If InStr(LCase(Path.GetFileName(target_file)), work_value) > 0 Then
 
                                 Dim profile_doc As New XmlDocument()
                                 Dim profile_list As XmlNodeList
@@ -138,7 +138,7 @@ Partial Public Class frmMainPage
                                 ' With no resolver, DTDs and external entities referenced by
                                 ' the profile file are not fetched while loading.
                                 profile_doc.XmlResolver = Nothing
-                                profile_doc.Load(profile_folder & "\" & Path.GetFileName(target_file.ToString))
+                                profile_doc.Load(profile_folder & "\" & Path.GetFileName(target_file))
 
                                 'Extract node list corresponding to raw data
                                 profile_list = profile_doc.GetElementsByTagName("Profile")
@@ -171,41 +171,41 @@ Partial Public Class frmMainPage
                                     filter_type_2 = ""
                                     filter_reset_2 = ""
                                     For i = 0 To profile_node.ChildNodes.Count - 1
-                                        If profile_node.ChildNodes.Item(i).Name.ToString = "Site" Then
+                                        If profile_node.ChildNodes.Item(i).Name = "Site" Then
                                             site_url = profile_node.ChildNodes.Item(i).InnerText
                                         End If
-                                        If profile_node.ChildNodes.Item(i).Name.ToString = "List" Then
+                                        If profile_node.ChildNodes.Item(i).Name = "List" Then
                                             list_id = profile_node.ChildNodes.Item(i).InnerText
                                         End If
-                                        If profile_node.ChildNodes.Item(i).Name.ToString = "Category" Then
+                                        If profile_node.ChildNodes.Item(i).Name = "Category" Then
                                             category = profile_node.ChildNodes.Item(i).InnerText
                                         End If
-                                        If profile_node.ChildNodes.Item(i).Name.ToString = "Approval_Email_Address" Then
+                                        If profile_node.ChildNodes.Item(i).Name = "Approval_Email_Address" Then
                                             ' Whether it is empty decides the first and third
                                             ' arguments when a new category is added below.
                                             approval_email_address = profile_node.ChildNodes.Item(i).InnerText
                                         End If
-                                        If profile_node.ChildNodes.Item(i).Name.ToString = "Source" Then
+                                        If profile_node.ChildNodes.Item(i).Name = "Source" Then
                                             source = profile_node.ChildNodes.Item(i).InnerText
                                         End If
-                                        If profile_node.ChildNodes.Item(i).Name.ToString = "View_Name" Then
+                                        If profile_node.ChildNodes.Item(i).Name = "View_Name" Then
                                             view_name = profile_node.ChildNodes.Item(i).InnerText
                                         End If
-                                        If profile_node.ChildNodes.Item(i).Name.ToString = "View_GUID" Then
+                                        If profile_node.ChildNodes.Item(i).Name = "View_GUID" Then
                                             view_guid = profile_node.ChildNodes.Item(i).InnerText
                                         End If
-                                        If profile_node.ChildNodes.Item(i).Name.ToString = "Document_Removal" Then
+                                        If profile_node.ChildNodes.Item(i).Name = "Document_Removal" Then
                                             document_removal_flag = profile_node.ChildNodes.Item(i).InnerText
                                         End If
                                         ' Credentials, Filter1, Filter2 and Column carry their
                                         ' settings in attributes rather than in inner text.
                                         ' Their attribute names are matched exactly, except on
                                         ' Column, where matching is case-insensitive.
-                                        Select Case profile_node.ChildNodes.Item(i).Name.ToString
+                                        Select Case profile_node.ChildNodes.Item(i).Name
                                             Case "Credentials"
                                                 For ii = 0 To profile_node.ChildNodes.Item(i).Attributes.Count - 1
-                                                    credential_name = profile_node.ChildNodes.Item(i).Attributes.Item(ii).Name.ToString
-                                                    credential_value = profile_node.ChildNodes.Item(i).Attributes.Item(ii).Value.ToString
+                                                    credential_name = profile_node.ChildNodes.Item(i).Attributes.Item(ii).Name
+                                                    credential_value = profile_node.ChildNodes.Item(i).Attributes.Item(ii).Value
                                                     If credential_name = "Type" Then
                                                         credential_type = credential_value
                                                     End If
@@ -236,8 +236,8 @@ Partial Public Class frmMainPage
                                                 Next
                                             Case "Filter1"
                                                 For ii = 0 To profile_node.ChildNodes.Item(i).Attributes.Count - 1
-                                                    credential_name = profile_node.ChildNodes.Item(i).Attributes.Item(ii).Name.ToString
-                                                    credential_value = profile_node.ChildNodes.Item(i).Attributes.Item(ii).Value.ToString
+                                                    credential_name = profile_node.ChildNodes.Item(i).Attributes.Item(ii).Name
+                                                    credential_value = profile_node.ChildNodes.Item(i).Attributes.Item(ii).Value
                                                     If credential_name = "Column" Then
                                                         filter_name_1 = credential_value
                                                     End If
@@ -259,8 +259,8 @@ Partial Public Class frmMainPage
                                                 Next
                                             Case "Filter2"
                                                 For ii = 0 To profile_node.ChildNodes.Item(i).Attributes.Count - 1
-                                                    credential_name = profile_node.ChildNodes.Item(i).Attributes.Item(ii).Name.ToString
-                                                    credential_value = profile_node.ChildNodes.Item(i).Attributes.Item(ii).Value.ToString
+                                                    credential_name = profile_node.ChildNodes.Item(i).Attributes.Item(ii).Name
+                                                    credential_value = profile_node.ChildNodes.Item(i).Attributes.Item(ii).Value
                                                     If credential_name = "Column" Then
                                                         filter_name_2 = credential_value
                                                     End If
@@ -284,8 +284,8 @@ Partial Public Class frmMainPage
                                                 ' item with that item's value.
                                                 column_count = column_count + 1
                                                 For ii = 0 To profile_node.ChildNodes.Item(i).Attributes.Count - 1
-                                                    credential_name = profile_node.ChildNodes.Item(i).Attributes.Item(ii).Name.ToString
-                                                    credential_value = profile_node.ChildNodes.Item(i).Attributes.Item(ii).Value.ToString
+                                                    credential_name = profile_node.ChildNodes.Item(i).Attributes.Item(ii).Name
+                                                    credential_value = profile_node.ChildNodes.Item(i).Attributes.Item(ii).Value
                                                     If LCase(credential_name) = "displayname" Then
                                                         column_list(column_count, 0) = credential_value
                                                     End If
@@ -484,9 +484,9 @@ Partial Public Class frmMainPage
                                                 ' FileRef has the form "12;#sites/team/Docs/a.docx".
                                                 ' Only the text between the first and the second "#"
                                                 ' is kept, giving "sites/team/Docs/a.docx".
-                                                file_name = file_name.Split(separator)(1).ToString()
+                                                file_name = file_name.Split(separator)(1)
                                                 separator = New Char() {"/"c}
-                                                file_name = site_url.Split(separator)(0).ToString() & "//" & site_url.Split(separator)(2).ToString() & "/" & file_name
+                                                file_name = site_url.Split(separator)(0) & "//" & site_url.Split(separator)(2) & "/" & file_name
 
                                                 'Look up the transfer history of the file.
                                                 check_file_history(site_id, file_name, mdp_file_name, mdp_source_size, mdp_source_date, mdp_source_editor, mdp_last_sent_path)

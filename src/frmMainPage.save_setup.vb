@@ -86,26 +86,26 @@ Partial Public Class frmMainPage
                         Array.Clear(xml_approval, xml_approval.GetLowerBound(0), xml_approval.Length)
                         If xml_t.NodeType <> XmlNodeType.XmlDeclaration Then
                             For i = 0 To xml_t.ChildNodes.Count - 1
-                                If xml_t.ChildNodes.Item(i).Name.ToString = "Site_ID" Then
+                                If xml_t.ChildNodes.Item(i).Name = "Site_ID" Then
                                     xml_sid = xml_t.ChildNodes.Item(i).InnerText
                                 End If
-                                If xml_t.ChildNodes.Item(i).Name.ToString = "Site_Name" Then
+                                If xml_t.ChildNodes.Item(i).Name = "Site_Name" Then
                                     xml_site_name = xml_t.ChildNodes.Item(i).InnerText
                                 End If
-                                If xml_t.ChildNodes.Item(i).Name.ToString = "User_ID" Then
+                                If xml_t.ChildNodes.Item(i).Name = "User_ID" Then
                                     xml_id = xml_t.ChildNodes.Item(i).InnerText
                                 End If
-                                If xml_t.ChildNodes.Item(i).Name.ToString = "User_Password" Then
+                                If xml_t.ChildNodes.Item(i).Name = "User_Password" Then
                                     xml_pw = xml_t.ChildNodes.Item(i).InnerText
                                 End If
-                                If xml_t.ChildNodes.Item(i).Name.ToString = "Target_Folder" Then
+                                If xml_t.ChildNodes.Item(i).Name = "Target_Folder" Then
                                     xml_target_folder = xml_t.ChildNodes.Item(i).InnerText
                                 End If
-                                If xml_t.ChildNodes.Item(i).Name.ToString = "Approval" Then
+                                If xml_t.ChildNodes.Item(i).Name = "Approval" Then
                                     sub_cnt = sub_cnt + 1
                                     For j = 0 To xml_t.ChildNodes.Item(i).Attributes.Count - 1
-                                        xml_n = xml_t.ChildNodes.Item(i).Attributes.Item(j).Name.ToString
-                                        xml_string = xml_t.ChildNodes.Item(i).Attributes.Item(j).Value.ToString
+                                        xml_n = xml_t.ChildNodes.Item(i).Attributes.Item(j).Name
+                                        xml_string = xml_t.ChildNodes.Item(i).Attributes.Item(j).Value
                                         If xml_n = "Category" Then
                                             xml_approval(sub_cnt, 0) = xml_string
                                         End If
@@ -270,8 +270,8 @@ Partial Public Class frmMainPage
                 web_sqlx += "from mdp_client_folder "
                 web_sqlx += "where site_id = '[SID]' "
                 web_sqlx += "and folder_type = 'DOCUMENT' "
-                web_sqlx += "and computer_id = '" & escape_sql_text(Environment.MachineName.ToString) & "' "
-                web_sqlx += "and security_id = '" & escape_sql_text(Environment.UserName.ToString) & "' "
+                web_sqlx += "and computer_id = '" & escape_sql_text(Environment.MachineName) & "' "
+                web_sqlx += "and security_id = '" & escape_sql_text(Environment.UserName) & "' "
                 web_sqlx += "and client_application = 'SPC' "
                 web_sqlx += "and " & random_and_for_query()
                 webdata_sql = web_sqlx
@@ -286,8 +286,8 @@ Partial Public Class frmMainPage
                     web_sqlx += "select "
                     web_sqlx += "'[SID]',"
                     web_sqlx += "'DOCUMENT', "
-                    web_sqlx += "'" & escape_sql_text(Environment.MachineName.ToString) & "',"
-                    web_sqlx += "'" & escape_sql_text(Environment.UserName.ToString) & "',"
+                    web_sqlx += "'" & escape_sql_text(Environment.MachineName) & "',"
+                    web_sqlx += "'" & escape_sql_text(Environment.UserName) & "',"
                     web_sqlx += "'" & escape_sql_text(i_target_folder.Text) & "', "
                     web_sqlx += "'SPC' "
                     web_sqlx += "where " & random_and_for_query()
@@ -297,8 +297,8 @@ Partial Public Class frmMainPage
                     web_sqlx = "update mdp_client_folder set folder = '" & escape_sql_text(i_target_folder.Text) & "' "
                     web_sqlx += "where site_id = '[SID]' "
                     web_sqlx += "and folder_type = 'DOCUMENT' "
-                    web_sqlx += "and computer_id = '" & escape_sql_text(Environment.MachineName.ToString) & "' "
-                    web_sqlx += "and security_id = '" & escape_sql_text(Environment.UserName.ToString) & "' "
+                    web_sqlx += "and computer_id = '" & escape_sql_text(Environment.MachineName) & "' "
+                    web_sqlx += "and security_id = '" & escape_sql_text(Environment.UserName) & "' "
                     web_sqlx += "and client_application = 'SPC' "
                     web_sqlx += "and " & random_and_for_query()
                     webdata_sql = web_sqlx
@@ -311,8 +311,8 @@ Partial Public Class frmMainPage
                 web_sqlx += "from mdp_client_folder "
                 web_sqlx += "where site_id = '[SID]' "
                 web_sqlx += "and folder_type = 'PROFILE' "
-                web_sqlx += "and computer_id = '" & escape_sql_text(Environment.MachineName.ToString) & "' "
-                web_sqlx += "and security_id = '" & escape_sql_text(Environment.UserName.ToString) & "' "
+                web_sqlx += "and computer_id = '" & escape_sql_text(Environment.MachineName) & "' "
+                web_sqlx += "and security_id = '" & escape_sql_text(Environment.UserName) & "' "
                 web_sqlx += "and client_application = 'SPC' "
                 web_sqlx += "and " & random_and_for_query()
                 webdata_sql = web_sqlx
@@ -322,8 +322,8 @@ Partial Public Class frmMainPage
                     web_sqlx += "select "
                     web_sqlx += "'[SID]',"
                     web_sqlx += "'PROFILE', "
-                    web_sqlx += "'" & escape_sql_text(Environment.MachineName.ToString) & "',"
-                    web_sqlx += "'" & escape_sql_text(Environment.UserName.ToString) & "',"
+                    web_sqlx += "'" & escape_sql_text(Environment.MachineName) & "',"
+                    web_sqlx += "'" & escape_sql_text(Environment.UserName) & "',"
                     web_sqlx += "'" & escape_sql_text(Application.StartupPath) & "', "
                     web_sqlx += "'SPC' "
                     web_sqlx += "where " & random_and_for_query()
@@ -334,8 +334,8 @@ Partial Public Class frmMainPage
                     web_sqlx = "update mdp_client_folder set folder = '" & escape_sql_text(Application.StartupPath) & "' "
                     web_sqlx += "where site_id = '[SID]' "
                     web_sqlx += "and folder_type = 'PROFILE' "
-                    web_sqlx += "and computer_id = '" & escape_sql_text(Environment.MachineName.ToString) & "' "
-                    web_sqlx += "and security_id = '" & escape_sql_text(Environment.UserName.ToString) & "' "
+                    web_sqlx += "and computer_id = '" & escape_sql_text(Environment.MachineName) & "' "
+                    web_sqlx += "and security_id = '" & escape_sql_text(Environment.UserName) & "' "
                     web_sqlx += "and client_application = 'SPC' "
                     web_sqlx += "and " & random_and_for_query()
                     webdata_sql = web_sqlx
@@ -390,60 +390,60 @@ Partial Public Class frmMainPage
                                                 meta_cnt = -1
                                                 Array.Clear(xml_meta, xml_meta.GetLowerBound(0), xml_meta.Length)
                                                 For i = 0 To xml_t.ChildNodes.Count - 1
-                                                    If xml_t.ChildNodes.Item(i).Name.ToString = "Application" Then
+                                                    If xml_t.ChildNodes.Item(i).Name = "Application" Then
                                                         xml_product_id = xml_t.ChildNodes.Item(i).InnerText
                                                     End If
-                                                    If xml_t.ChildNodes.Item(i).Name.ToString = "Site_ID" Then
+                                                    If xml_t.ChildNodes.Item(i).Name = "Site_ID" Then
                                                         xml_sid = xml_t.ChildNodes.Item(i).InnerText
                                                     End If
-                                                    If xml_t.ChildNodes.Item(i).Name.ToString = "Site_Name" Then
+                                                    If xml_t.ChildNodes.Item(i).Name = "Site_Name" Then
                                                         xml_site_name = xml_t.ChildNodes.Item(i).InnerText
                                                     End If
-                                                    If xml_t.ChildNodes.Item(i).Name.ToString = "User_ID" Then
+                                                    If xml_t.ChildNodes.Item(i).Name = "User_ID" Then
                                                         xml_id = xml_t.ChildNodes.Item(i).InnerText
                                                     End If
-                                                    If xml_t.ChildNodes.Item(i).Name.ToString = "User_Password" Then
+                                                    If xml_t.ChildNodes.Item(i).Name = "User_Password" Then
                                                         xml_pw = xml_t.ChildNodes.Item(i).InnerText
                                                     End If
-                                                    If xml_t.ChildNodes.Item(i).Name.ToString = "Status" Then
+                                                    If xml_t.ChildNodes.Item(i).Name = "Status" Then
                                                         xml_status = xml_t.ChildNodes.Item(i).InnerText
                                                     End If
-                                                    If xml_t.ChildNodes.Item(i).Name.ToString = "Approval_Email_Address" Then
+                                                    If xml_t.ChildNodes.Item(i).Name = "Approval_Email_Address" Then
                                                         xml_approval_email_address = xml_t.ChildNodes.Item(i).InnerText
                                                     End If
 
-                                                    If xml_t.ChildNodes.Item(i).Name.ToString = "File_Name" Then
+                                                    If xml_t.ChildNodes.Item(i).Name = "File_Name" Then
                                                         xml_file = xml_t.ChildNodes.Item(i).InnerText
                                                     End If
-                                                    If xml_t.ChildNodes.Item(i).Name.ToString = "Source" Then
+                                                    If xml_t.ChildNodes.Item(i).Name = "Source" Then
                                                         xml_source = xml_t.ChildNodes.Item(i).InnerText
                                                     End If
 
-                                                    If xml_t.ChildNodes.Item(i).Name.ToString = "Category" Then
+                                                    If xml_t.ChildNodes.Item(i).Name = "Category" Then
                                                         xml_cat = xml_t.ChildNodes.Item(i).InnerText
                                                     End If
-                                                    If xml_t.ChildNodes.Item(i).Name.ToString = "Process" Then
+                                                    If xml_t.ChildNodes.Item(i).Name = "Process" Then
                                                         xml_process = xml_t.ChildNodes.Item(i).InnerText
                                                     End If
-                                                    If xml_t.ChildNodes.Item(i).Name.ToString = "Display_Start" Then
+                                                    If xml_t.ChildNodes.Item(i).Name = "Display_Start" Then
                                                         xml_ds = xml_t.ChildNodes.Item(i).InnerText
                                                     End If
-                                                    If xml_t.ChildNodes.Item(i).Name.ToString = "Display_End" Then
+                                                    If xml_t.ChildNodes.Item(i).Name = "Display_End" Then
                                                         xml_de = xml_t.ChildNodes.Item(i).InnerText
                                                     End If
-                                                    If xml_t.ChildNodes.Item(i).Name.ToString = "Display" Then
+                                                    If xml_t.ChildNodes.Item(i).Name = "Display" Then
                                                         xml_dp = xml_t.ChildNodes.Item(i).InnerText
                                                     End If
-                                                    If xml_t.ChildNodes.Item(i).Name.ToString = "Active" Then
+                                                    If xml_t.ChildNodes.Item(i).Name = "Active" Then
                                                         xml_active = xml_t.ChildNodes.Item(i).InnerText
                                                     End If
 
 
-                                                    If xml_t.ChildNodes.Item(i).Name.ToString = "Meta" Then
+                                                    If xml_t.ChildNodes.Item(i).Name = "Meta" Then
                                                         meta_cnt = meta_cnt + 1
                                                         For j = 0 To xml_t.ChildNodes.Item(i).Attributes.Count - 1
-                                                            xml_n = xml_t.ChildNodes.Item(i).Attributes.Item(j).Name.ToString
-                                                            xml_string = xml_t.ChildNodes.Item(i).Attributes.Item(j).Value.ToString
+                                                            xml_n = xml_t.ChildNodes.Item(i).Attributes.Item(j).Name
+                                                            xml_string = xml_t.ChildNodes.Item(i).Attributes.Item(j).Value
                                                             If xml_n = "DisplayName" Then
                                                                 xml_meta(meta_cnt, 0) = xml_string
                                                             End If

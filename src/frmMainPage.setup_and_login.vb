@@ -149,7 +149,7 @@ Partial Public Class frmMainPage
         Dim x_sql As String
 
         '-----
-        x_sql = "SELECT *,'[" & Now.ToString & "]' as ROWDATE,'[ROWEND]' as ROWEND from mdp_user_message where site_id in ('SYSTEM','[SID]') and active = 'Y' and product_id = '' and " & random_and_for_query()
+        x_sql = "SELECT *,'[" & Now & "]' as ROWDATE,'[ROWEND]' as ROWEND from mdp_user_message where site_id in ('SYSTEM','[SID]') and active = 'Y' and product_id = '' and " & random_and_for_query()
         x_sql &= " order by site_id desc"
 
         webdata_sql = x_sql
@@ -221,7 +221,7 @@ Partial Public Class frmMainPage
         Dim version_minor As String
         Dim version_revision As String
 
-        x_sql = "SELECT *,'[" & Now.ToString & "]' as ROWDATE,'[ROWEND]' as ROWEND from mdp_user_message where site_id in ('SYSTEM','[SID]') and active = 'Y' and product_id = 'SPC' and " & random_and_for_query()
+        x_sql = "SELECT *,'[" & Now & "]' as ROWDATE,'[ROWEND]' as ROWEND from mdp_user_message where site_id in ('SYSTEM','[SID]') and active = 'Y' and product_id = 'SPC' and " & random_and_for_query()
         x_sql &= " order by site_id desc"
         webdata_sql = x_sql
         webdata.ShowDialog()
@@ -236,7 +236,7 @@ Partial Public Class frmMainPage
             user_id = webdata_fields(1, get_column_id("user_id"))
             target_repeating = webdata_fields(1, get_column_id("repeating"))
 
-            x_sql = "SELECT dbo.mdp_product.product_name, dbo.mdp_product.version_major, dbo.mdp_product.version_minor, dbo.mdp_product.version_revision, dbo.mdp_product.release_date, dbo.mdp_product.release_type, dbo.mdp_product.active,'[" & Now.ToString & "]' as ROWDATE,'[ROWEND]' as ROWEND "
+            x_sql = "SELECT dbo.mdp_product.product_name, dbo.mdp_product.version_major, dbo.mdp_product.version_minor, dbo.mdp_product.version_revision, dbo.mdp_product.release_date, dbo.mdp_product.release_type, dbo.mdp_product.active,'[" & Now & "]' as ROWDATE,'[ROWEND]' as ROWEND "
             x_sql &= "FROM dbo.mdp_user_message INNER JOIN dbo.mdp_product ON dbo.mdp_user_message.product_id = dbo.mdp_product.product_id "
             x_sql &= "WHERE     (dbo.mdp_product.active = 'Y') and (dbo.mdp_user_message.product_id = 'SPC') and " & random_and_for_query()
             webdata_sql = x_sql
@@ -323,7 +323,7 @@ Partial Public Class frmMainPage
 
             get_user_counter = 1
             Do
-                x_sql = "SELECT *,'[" & Now.ToString & "]' as ROWDATE,'[ROWEND]' as ROWEND "
+                x_sql = "SELECT *,'[" & Now & "]' as ROWDATE,'[ROWEND]' as ROWEND "
                 x_sql &= "from v_mdp_site_user "
                 x_sql &= "where site_id = '[SID]' and "
                 x_sql &= "user_id = '" & target_account_id & "' and "
@@ -403,24 +403,24 @@ Partial Public Class frmMainPage
                     xml_account_list = x_xml_MDPSPC_config.GetElementsByTagName("Account")
                     For Each account_element In xml_account_list
                         For x = 0 To account_element.ChildNodes.Count - 1
-                            If account_element.ChildNodes.Item(x).Name.ToString = "Site_ID" Then
+                            If account_element.ChildNodes.Item(x).Name = "Site_ID" Then
                                 current_account = account_element.ChildNodes.Item(x).InnerText
                             End If
                             If current_account = Me.i_site_id.Text Then
-                                If account_element.ChildNodes.Item(x).Name.ToString = "Site_Name" Then
+                                If account_element.ChildNodes.Item(x).Name = "Site_Name" Then
                                     site_name_found = -1
                                 End If
-                                If account_element.ChildNodes.Item(x).Name.ToString = "User_ID" Then
+                                If account_element.ChildNodes.Item(x).Name = "User_ID" Then
                                     account_element.ChildNodes.Item(x).InnerText = target_account_id_enc
                                 End If
-                                If account_element.ChildNodes.Item(x).Name.ToString = "User_Password" Then
+                                If account_element.ChildNodes.Item(x).Name = "User_Password" Then
                                     account_element.ChildNodes.Item(x).InnerText = target_account_pw_enc
                                 End If
                             End If
                         Next
                         site_name_found = 0
                         For y = 0 To account_element.ChildNodes.Count - 1
-                            If account_element.ChildNodes.Item(y).Name.ToString = "Site_Name" Then
+                            If account_element.ChildNodes.Item(y).Name = "Site_Name" Then
                                 site_name_found = -1
                                 Exit For
                             End If

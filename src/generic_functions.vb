@@ -219,7 +219,7 @@ Public Class generic_functions
             frmMainPage.i_site_id.Items.Clear()
             For Each node In nodelist
                 For n = 0 To (node.ChildNodes.Count - 1)
-                    If node.ChildNodes.Item(n).Name.ToString = "Site_ID" Then
+                    If node.ChildNodes.Item(n).Name = "Site_ID" Then
                         frmMainPage.i_site_id.Items.Add(node.ChildNodes.Item(n).InnerText)
                     End If
                 Next n
@@ -248,16 +248,16 @@ Public Class generic_functions
             nodelist = doc.GetElementsByTagName("Account")
             For Each node In nodelist
                 For n = 0 To (node.ChildNodes.Count - 1)
-                    If node.ChildNodes.Item(n).Name.ToString = "Site_ID" Then
+                    If node.ChildNodes.Item(n).Name = "Site_ID" Then
                         tmp_site_id = node.ChildNodes.Item(n).InnerText
                     End If
-                    If node.ChildNodes.Item(n).Name.ToString = "Site_Name" Then
+                    If node.ChildNodes.Item(n).Name = "Site_Name" Then
                         tmp_site_name = node.ChildNodes.Item(n).InnerText
                     End If
-                    If node.ChildNodes.Item(n).Name.ToString = "User_ID" Then
+                    If node.ChildNodes.Item(n).Name = "User_ID" Then
                         tmp_uid = node.ChildNodes.Item(n).InnerText
                     End If
-                    If node.ChildNodes.Item(n).Name.ToString = "User_Password" Then
+                    If node.ChildNodes.Item(n).Name = "User_Password" Then
                         tmp_upwd = node.ChildNodes.Item(n).InnerText
                     End If
                 Next n

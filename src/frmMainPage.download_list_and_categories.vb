@@ -148,7 +148,6 @@ Partial Public Class frmMainPage
         source = Replace(LCase(source), "\", "_")
 
         Dim list_file As String = source & ".xml"
-        Dim new_list_file As String = "new_" & source & ".xml"
 
 
         Dim attrib_value As String

@@ -39,15 +39,12 @@ Partial Public Class frmMainPage
         Dim site_id As String = ""
         Dim sql As String
         Dim check_size As String = ""
-        Dim folder_filter As String = ""
         Dim work_value As String
         Dim filter_value As String = ""
         Dim site_url As String = ""
         Dim credential_value As String = ""
         Dim view_guid As String = ""
         Dim view_name As String = ""
-        Dim target_meta_data As String = ""
-        Dim item_title As String
         Dim separator() As Char
 
         '****  Begin HTTP File Pick Up Section
@@ -491,8 +488,6 @@ Partial Public Class frmMainPage
                                                 'Look up the transfer history of the file.
                                                 check_file_history(site_id, file_name, mdp_file_name, mdp_source_size, mdp_source_date, mdp_source_editor, mdp_last_sent_path)
 
-                                                item_title = ""
-
                                                 Try
                                                     ' Text after the first "#" is kept, because InStr is
                                                     ' 1-based and Substring is 0-based. For example,
@@ -699,13 +694,6 @@ Partial Public Class frmMainPage
                                                             update_file_history(file_name, destination_file, category, item_size, item_last_modified)
                                                             generic_functions.obreren_log("Document Processing", "File Update Request, File:  " & destination_file)
                                                         End If
-
-                                                        For Each my_column As DataColumn In my_dataset.Tables("row").Columns
-                                                            item_title = item_title & _
-                                                                         my_column.ColumnName & _
-                                                                          " = " & _
-                                                                          myrow(my_column).ToString() & vbCrLf
-                                                        Next
 
                                                         Dim myList1 As WSLists.Lists
                                                         myList1 = New WSLists.Lists
